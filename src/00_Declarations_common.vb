@@ -25,6 +25,7 @@ Public uCon_help As udtCon_help
 Public uCrypt As udtEncryption
 Public uActive As udtActive
 Public uReg As udtRegistration
+Public uLog As udtLog
 
 ''' <summary>
 ''' GetUserNameA writes into the buffer it is given, so lpBuffer must already hold enough characters
@@ -381,7 +382,7 @@ Structure udtApplication
             ' Uses uApp.Short_name, not Me.Short_name; the two agree only when this runs as
             ' uApp.Initialise(). Short_name must already be set, or these paths end in the bare
             ' folder.
-            Me.Appdata_path = Environ("APPDATA") & _
+            Me.Appdata_path = System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData) & _
                                           "\GalnoTor Systems\" & uApp.Short_name
             Me.Error_log_loc = Me.Appdata_path & "\" & Me.Short_name & " error log.txt"
             Me.Prog_file_path = uLIS.Prog_file_path & "\" & Me.Short_name
@@ -708,7 +709,8 @@ Structure udtEmail
             Me.From_address = "sender@mail.example"
             uCrypt.Plaintext = "ENCRYPTED_PASSWORD_PLACEHOLDER"
             Me.From_password = Crypt_rc4_fn(uCrypt.Plaintext, uCrypt.Private_key, False)
-            Me.Smtp_server = "smtp.live.com"
+            ' TEMPLATE_SMTP_SERVER, where it is set, points the program at another mail server.
+            Me.Smtp_server = If(Environ("TEMPLATE_SMTP_SERVER") <> "", Environ("TEMPLATE_SMTP_SERVER"), "smtp.live.com")
 
             ' The client is built from uApp.Email_udt rather than Me. It gets this instance's
             ' server and credentials only when this runs as uApp.Email_udt.Initialise().
@@ -768,6 +770,7 @@ Enum udtAlert_types As Integer
     Critical = 1
     Exclamation = 2
     Information = 3
+    Warning = Exclamation
 End Enum
 
 Structure udtApplication_subroutine_names
@@ -967,6 +970,12 @@ Enum udtDialogue_position As Integer
     Top_right = 3
     Bottom_left = 4
     Bottom_right = 5
+    ' The names frmDialogue_Load places the dialogue by, joined to the positions the callers pass.
+    Centre_on_form = Full
+    Under_parent_control = Top_left
+    Under_dialogue_box = Top_right
+    Under_HTML_edit = Bottom_left
+    Under_right_edge_of_HTML_edit = Bottom_right
 End Enum
 
 Enum udtDialogue_types As Integer
@@ -976,6 +985,83 @@ Enum udtDialogue_types As Integer
     Okay_cancel = 3
     Yes_no = 4
     Question = 5
+    ' The names the dialogue code tests, joined to the types the callers set.
+    Combo_list = Chooser
+    Combo_box = Chooser
+    Yes_no_cancel = Chooser
+    Ok_or_Cancel = Okay_cancel
+    Yes_or_no = Yes_no
+    Text_entry = Question
+    Text_box = Question
+    Free_text = Question
+    Memory_query = 6
+    Password = 7
+    ProgressBar = 8
+End Enum
+
+''' <summary>
+''' The stages of frmMain_Load_part_02. They follow frmMain_Load's stages 1 to 6 and
+''' Environment_determine's stages 7 to 26, in the order they run.
+''' </summary>
+Enum StartupSequenceType As Integer
+    Environment_determined = 27
+    Preset_form_elements = 28
+    Preset_form_locations = 29
+    Set_or_hide_form_elements_part_2 = 30
+    Show_tabs = 31
+    Speak_greeting = 32
+    Greeting_part_2 = 33
+    Greeting_part_3 = 34
+    Test_for_key_press = 35
+    Take_command_line_arguments = 36
+    Fill_details_controls = 37
+    StartupSequenceComplete = 38
+End Enum
+
+''' <summary>
+''' From Memory_instantiate's stage on, the memory exists and Log_write also writes to it.
+''' </summary>
+Enum e_Startup_sequence As Integer
+    MEMORY_check_database_prefix_table_exists = 18
+End Enum
+
+''' <summary>
+''' Log_write's speech levels, on the scale of the speech setting: 0 mute, 1 some, 2 verbose.
+''' </summary>
+Enum e_Speech_level As Integer
+    Minimal = 1
+End Enum
+
+Structure udtLog
+    Public Const Diagnostic As Integer = e_Speech_level.Minimal
+End Structure
+
+''' <summary>
+''' uApp.Terminating counts requests to terminate, one at a time, so not terminating is 0 in each.
+''' </summary>
+Enum e_Termination_state As Integer
+    [Continue] = 0
+    Terminating_phase_1 = 1
+    Terminating_phase_3 = 3
+End Enum
+
+Enum udtTerminating_levels As Integer
+    none = 0
+End Enum
+
+Enum udtTerminating As Integer
+    No = 0
+End Enum
+
+Enum udtTerminate As Integer
+    No = 0
+End Enum
+
+Enum ENUM_TERMINATING As Integer
+    False_ = 0
+    Form_loading = 1
+    Form_unloading = 2
+    Form_closing = 3
 End Enum
 
 Structure udtFile

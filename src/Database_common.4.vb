@@ -582,7 +582,7 @@ Exit_:
         ' In a single-line If, every statement after Else belongs to the Else, so the status label
         ' is marked failed only when the rename failed.
         If lLocals.Success = udtBoolean_extended.True_ Then uOp.Success = True _
-        Else : uOp.Success = False : Call frmMain.Statuslabel1_failed(lLocals.Subr)
+        Else uOp.Success = False : Call frmMain.Statuslabel1_failed(lLocals.Subr)
     End Sub
 #End Region
 
@@ -615,7 +615,7 @@ Exit_:
         uOp.Subr = ""
         ' Any value other than an explicit False_ is reported as success.
         If lLocals.Success <> udtBoolean_extended.False_ Then uOp.Success = True _
-        Else : uOp.Success = False
+        Else uOp.Success = False
     End Sub
 #End Region
 

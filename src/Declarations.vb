@@ -37,8 +37,12 @@ Public Module Declarations
     End Structure
 
     Public gCon_help As udtCon_help_uncommon
+    Public Structure udtCon_help_uncommon
+    End Structure
 
     Public gUser As udtUser_uncommon
+    Public Structure udtUser_uncommon
+    End Structure
 
 #End Region
 

@@ -17,7 +17,7 @@ Module General
 
         ' An empty number or "0" means none was supplied, so the user is asked for one.
         If tCredit_card_number = "" Or tCredit_card_number = "0" Then
-            tCredit_card_number = Inputbox_OBTELIO("Enter the credit card number.", "", frmMain.tabControl_main, udtDialogue_position.Top_left)
+            tCredit_card_number = Inputbox_LIS("Enter the credit card number.", "", frmMain.tabControl_main, udtDialogue_position.Top_left)
             ' Only a number typed at the prompt is copied here, and the digit test below reads
             ' this copy.
             tCard_number_check_return = tCredit_card_number
@@ -302,7 +302,7 @@ Next_step:
             ' Every branch that rejects sets uError.Message, so one critical OK-only box shows the
             ' reason.
             If Not uError.Message = "" Then
-                uOp.Result = Msgbox_OBTELIO(uError.Message, udtAlert_types.Critical, udtDialogue_types.Okay_only, frmMain.tabControl_main, udtDialogue_position.Top_left)
+                uOp.Result = Msgbox_LIS(uError.Message, udtAlert_types.Critical, udtDialogue_types.Okay_only, frmMain.tabControl_main, udtDialogue_position.Top_left)
             End If
         End If
 

@@ -505,7 +505,7 @@ Public Function Date_format_detect_fn(tInput As String, tFor_sql As Boolean, Opt
 
   sYear = Year(dInput2)
   sMonth = Month(dInput2)
-  sDay = Day(dInput2)
+  sDay = DateAndTime.Day(dInput2)
 
   Select Case sYear
     Case 2001

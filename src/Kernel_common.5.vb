@@ -213,7 +213,7 @@ L0:     uL.Error_number = Err.Number : uL.Error_description = Err.Description : 
 
 #End Region
 
-    Sub Msgbox_LIS_top(ByVal tPrompt As String, ByVal tAlert As udtAlert_types, ByVal tType As udtDialogue_types, ByVal tCalled_from As String)
+    Sub Msgbox_LIS_top(ByVal tPrompt As String, ByVal tAlert As udtAlert_types, Optional ByVal tType As udtDialogue_types = udtDialogue_types.Okay_only, Optional ByVal tCalled_from As String = "")
 
         Dim uL As New udtLocals
 
@@ -283,7 +283,7 @@ L0:     If uL.Success <> udtBoolean_extended.False_ Then uL.Success = udtBoolean
 
     End Function
 
-    Sub Inputbox_LIS_top(ByVal tPrompt As String, ByVal tResponse_suggestion As String, ByVal tCalled_from As String)
+    Sub Inputbox_LIS_top(ByVal tPrompt As String, Optional ByVal tResponse_suggestion As String = "", Optional ByVal tCalled_from As String = "")
 
         Dim uL As New udtLocals
 

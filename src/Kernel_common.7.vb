@@ -17,7 +17,7 @@ Partial Module Kernel_common
     ''' udtLocals is a structure passed ByVal, so the normalising of Status and Action below
     ''' never reaches the caller.
     ''' </summary>
-    Public Sub Log_write(ByVal tLocals_external As udtLocals, ByVal tSpeech_level As Integer, Optional ByVal tText_only As Boolean = False)
+    Public Sub Log_write(ByVal tLocals_external As udtLocals, Optional ByVal tSpeech_level As Integer = 0, Optional ByVal tText_only As Boolean = False)
         Dim tError_clone_last As udtError
         Dim tFile As udtFile = Nothing
         Dim tLocals As udtLocals = Nothing
@@ -529,5 +529,14 @@ Error_handler:
         uOp.Subr = ""
     End Sub
 #End Region
+
+    ''' <summary>
+    ''' The start of a routine: logs the caller's Subr with its Status "Initiation" and makes it the
+    ''' current uOp.Subr.
+    ''' </summary>
+    Public Sub Procedure_initiate(ByRef tLocals As udtLocals)
+        Log_write(tLocals, 0)
+        uOp.Subr = tLocals.Subr
+    End Sub
 
 End Module

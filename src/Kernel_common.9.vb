@@ -1,15 +1,6 @@
 Imports System.Runtime.InteropServices
 
 Partial Module Kernel_common
-    <DllImport("Shell32", CharSet:=CharSet.Auto, SetLastError:=True)> Public Function ShellExecute( _
-            ByVal hwnd As IntPtr, _
-            ByVal lpOperation As String, _
-            ByVal lpFile As String, _
-            ByVal pParameters As String, _
-            ByVal lpDirectory As String, _
-            ByVal nShowCmd As Integer) As IntPtr
-    End Function
-
     Public Sub Registration_request_email()
         Const C_SUBR As String = "Registration request email"
         Dim Locals As udtLocals = Nothing, File As udtFile = Nothing

@@ -90,6 +90,351 @@ Partial Public Class frmMain
 
     End Sub
 
+#Region "Mp3 tags"
+
+    ''' <summary>
+    ''' The 80 standard ID3v1 genres; a genre's number is its place in this list, from 0. A number
+    ''' outside the list is shown and written as the number itself.
+    ''' </summary>
+    Private Const cId3v1_genres As String = "Blues|Classic Rock|Country|Dance|Disco|Funk|Grunge|Hip-Hop|Jazz|Metal|New Age|Oldies|Other|Pop|R&B|Rap|Reggae|Rock|Techno|Industrial|" &
+        "Alternative|Ska|Death Metal|Pranks|Soundtrack|Euro-Techno|Ambient|Trip-Hop|Vocal|Jazz+Funk|Fusion|Trance|Classical|Instrumental|Acid|House|Game|Sound Clip|Gospel|Noise|" &
+        "AlternRock|Bass|Soul|Punk|Space|Meditative|Instrumental Pop|Instrumental Rock|Ethnic|Gothic|Darkwave|Techno-Industrial|Electronic|Pop-Folk|Eurodance|Dream|Southern Rock|Comedy|Cult|Gangsta|" &
+        "Top 40|Christian Rap|Pop/Funk|Jungle|Native American|Cabaret|New Wave|Psychadelic|Rave|Showtunes|Trailer|Lo-Fi|Tribal|Acid Punk|Acid Jazz|Polka|Retro|Musical|Rock & Roll|Hard Rock"
+
+    ''' <summary>
+    ''' Fills column 1 ("Mp3 Tag") of dgvMusic_details, rows 0 to 6 (artist, album, year, track
+    ''' number, title, comment, genre), from the ID3v1 tag of gMusic.File_original_full_name: the
+    ''' last 128 bytes, starting "TAG". A zero byte 125 followed by a nonzero byte 126 is the ID3v1.1
+    ''' track number, and the comment is then 28 bytes instead of 30. Text is ISO-8859-1, cut at the
+    ''' first zero byte, with trailing spaces trimmed. A file without the tag leaves the column
+    ''' blank and still succeeds. The outcome is in uOp.Success.
+    ''' </summary>
+    Public Sub Mp3_tag_v1_get()
+
+        Dim uLocal As udtLocals = Nothing
+        Dim tStream As System.IO.FileStream = Nothing
+        Dim tTag(127) As Byte
+        Dim tValue(6) As String
+        Dim tGenres() As String = Split(cId3v1_genres, "|")
+        Dim n As Integer
+        ' tLength bytes of tBytes from tStart, cut at the first zero byte, with trailing spaces
+        ' trimmed. It captures no variable, which On Error would not allow.
+        Dim Field_read = Function(tBytes() As Byte, tStart As Integer, tLength As Integer) As String
+                             Dim tString As String = System.Text.Encoding.GetEncoding(28591).GetString(tBytes, tStart, tLength)
+                             If InStr(tString, vbNullChar) > 0 Then tString = Microsoft.VisualBasic.Left(tString, InStr(tString, vbNullChar) - 1)
+                             Return RTrim(tString)
+                         End Function
+
+        uLocal.Subr = "Mp3 tag v1 get"
+        uOp.Subr = uLocal.Subr
+        uLocal.Status = "Initiation"
+
+        On Error GoTo Error_handler
+
+        For n = 0 To 6 : tValue(n) = "" : Next
+
+        uLocal.Action = "Read tag"
+        tStream = New System.IO.FileStream(gMusic.File_original_full_name, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.Read)
+        If tStream.Length >= 128 Then
+            tStream.Seek(-128, System.IO.SeekOrigin.End)
+            For n = 0 To 127 : tTag(n) = CByte(tStream.ReadByte()) : Next
+        End If
+        tStream.Close() : tStream = Nothing
+
+        If tTag(0) = Asc("T") And tTag(1) = Asc("A") And tTag(2) = Asc("G") Then
+
+            uLocal.Action = "Decode tag"
+            tValue(4) = Field_read(tTag, 3, 30)
+            tValue(0) = Field_read(tTag, 33, 30)
+            tValue(1) = Field_read(tTag, 63, 30)
+            tValue(2) = Field_read(tTag, 93, 4)
+            If tTag(125) = 0 And tTag(126) <> 0 Then
+                tValue(5) = Field_read(tTag, 97, 28)
+                tValue(3) = CStr(tTag(126))
+            Else
+                tValue(5) = Field_read(tTag, 97, 30)
+            End If
+            ' 255 means no genre.
+            If tTag(127) <= UBound(tGenres) Then
+                tValue(6) = tGenres(tTag(127))
+            ElseIf tTag(127) <> 255 Then
+                tValue(6) = CStr(tTag(127))
+            End If
+
+        Else
+
+            uLocal.Action = "No ID3v1 tag"
+
+        End If
+
+        uLocal.Action = uLocal.Action & ", fill column Mp3 Tag"
+        While dgvMusic_details.Rows.Count < 7
+            dgvMusic_details.Rows.Add()
+        End While
+        For n = 0 To 6
+            dgvMusic_details.Item(1, n).Value = tValue(n)
+        Next
+
+        uLocal.Success = udtBoolean_extended.True_
+        GoTo Exit_point
+
+Error_handler:
+        uLocal.Error_number = Err.Number : uLocal.Error_description = Err.Description : uLocal.Error_source = Err.Source
+        uLocal.Action = uLocal.Action & ": error " & Err.Number & ", " & Err.Description
+        Stop
+        uLocal.Error_count += 1 : uLocal.Status = "Failed" : uLocal.Success = udtBoolean_extended.False_
+        If tStream IsNot Nothing Then tStream.Close() : tStream = Nothing
+        Resume Exit_point
+
+Exit_point:
+        If uLocal.Status = "Cancelled" Or uLocal.Status = "Failed" Then uLocal.Status = "Failed" : uLocal.Success = udtBoolean_extended.False_ Else uLocal.Status = "Completion"
+        Log_write(uLocal, 0, False)
+        uOp.Subr = ""
+        If uLocal.Success = udtBoolean_extended.True_ Then uOp.Success = True Else uOp.Success = False
+
+    End Sub
+
+    ''' <summary>
+    ''' Writes gMusic.Track_* into the ID3v1 tag of gMusic.File_original_full_name, over the tag
+    ''' already there or appended when there is none. With a track number (1 to 255; "3/12" counts
+    ''' as 3) the tag is ID3v1.1 and the comment holds 28 bytes, otherwise 30. The genre is a name
+    ''' from cId3v1_genres in any letter case, a number 0 to 255, or blank.
+    ''' Values that do not fit ID3v1 (text over 30 bytes, a year over 4 characters, characters
+    ''' outside ISO-8859-1, an unknown genre) are not cut: nothing is written and uOp.Success is
+    ''' False, and the caller then writes an ID3v2 tag with Mp3_tag_v2_set.
+    ''' </summary>
+    Public Sub Mp3_tag_v1_set()
+
+        Dim uLocal As udtLocals = Nothing
+        Dim tStream As System.IO.FileStream = Nothing
+        Dim tTag(127) As Byte
+        Dim tGenres() As String = Split(cId3v1_genres, "|")
+        Dim tTrack As Integer = 0
+        Dim tGenre As Integer = 255
+        Dim tComment_length As Integer = 30
+        Dim tString As String
+        Dim tHas_tag As Boolean
+        Dim n As Integer
+        ' Puts tText into tInto at tStart, padded with zero bytes to tLength; False when it does not
+        ' fit. It captures no variable, which On Error would not allow.
+        Dim Field_write = Function(tInto() As Byte, tText As String, tStart As Integer, tLength As Integer) As Boolean
+                              Dim tEncoding As System.Text.Encoding = System.Text.Encoding.GetEncoding(28591)
+                              Dim tBytes() As Byte = tEncoding.GetBytes(tText & "")
+                              If tBytes.Length > tLength Or tEncoding.GetString(tBytes) <> tText & "" Then Return False
+                              Array.Copy(tBytes, 0, tInto, tStart, tBytes.Length)
+                              Return True
+                          End Function
+
+        uLocal.Subr = "Mp3 tag v1 set"
+        uOp.Subr = uLocal.Subr
+        uLocal.Status = "Initiation"
+
+        On Error GoTo Error_handler
+
+        uLocal.Action = "Track number"
+        tString = Trim(gMusic.Track_number & "")
+        If InStr(tString, "/") > 0 Then tString = Trim(Microsoft.VisualBasic.Left(tString, InStr(tString, "/") - 1))
+        If tString <> "" Then
+            If tString Like "*[!0-9]*" Or Len(tString) > 3 Then uLocal.Msg = "The track number" : GoTo Does_not_fit
+            tTrack = CInt(tString)
+            If tTrack > 255 Then uLocal.Msg = "The track number" : GoTo Does_not_fit
+            If tTrack > 0 Then tComment_length = 28
+        End If
+
+        uLocal.Action = "Genre"
+        tString = Trim(gMusic.Track_genre & "")
+        If tString <> "" Then
+            tGenre = -1
+            If Not (tString Like "*[!0-9]*") And Len(tString) <= 3 Then
+                If CInt(tString) <= 255 Then tGenre = CInt(tString)
+            Else
+                For n = 0 To UBound(tGenres)
+                    If StrComp(tGenres(n), tString, CompareMethod.Text) = 0 Then tGenre = n : Exit For
+                Next
+            End If
+            If tGenre < 0 Then uLocal.Msg = "The genre" : GoTo Does_not_fit
+        End If
+
+        uLocal.Action = "Build tag"
+        tTag(0) = Asc("T") : tTag(1) = Asc("A") : tTag(2) = Asc("G")
+        If Not Field_write(tTag, Trim(gMusic.Track_title & ""), 3, 30) Then uLocal.Msg = "The title" : GoTo Does_not_fit
+        If Not Field_write(tTag, Trim(gMusic.Track_artist & ""), 33, 30) Then uLocal.Msg = "The artist" : GoTo Does_not_fit
+        If Not Field_write(tTag, Trim(gMusic.Track_album & ""), 63, 30) Then uLocal.Msg = "The album" : GoTo Does_not_fit
+        If Not Field_write(tTag, Trim(gMusic.Track_year & ""), 93, 4) Then uLocal.Msg = "The year" : GoTo Does_not_fit
+        If Not Field_write(tTag, Trim(gMusic.Track_comment & ""), 97, tComment_length) Then uLocal.Msg = "The comment" : GoTo Does_not_fit
+        ' ID3v1.1: a zero byte, then the track number, in the comment's last two bytes.
+        If tTrack > 0 Then tTag(125) = 0 : tTag(126) = CByte(tTrack)
+        tTag(127) = CByte(tGenre)
+
+        uLocal.Action = "Write tag"
+        tStream = New System.IO.FileStream(gMusic.File_original_full_name, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite, System.IO.FileShare.None)
+        If tStream.Length >= 128 Then
+            tStream.Seek(-128, System.IO.SeekOrigin.End)
+            tHas_tag = tStream.ReadByte() = Asc("T") AndAlso tStream.ReadByte() = Asc("A") AndAlso tStream.ReadByte() = Asc("G")
+        End If
+        If tHas_tag Then
+            uLocal.Action = "Replace tag"
+            tStream.Seek(-128, System.IO.SeekOrigin.End)
+        Else
+            uLocal.Action = "Append tag"
+            tStream.Seek(0, System.IO.SeekOrigin.End)
+        End If
+        tStream.Write(tTag, 0, 128)
+        tStream.Close() : tStream = Nothing
+
+        uLocal.Success = udtBoolean_extended.True_
+        GoTo Exit_point
+
+Does_not_fit:
+        ' Not an error: the values are for an ID3v2 tag.
+        uLocal.Action = uLocal.Msg & " does not fit an ID3v1 tag"
+        uLocal.Status = "Failed" : uLocal.Success = udtBoolean_extended.False_
+        GoTo Exit_point
+
+Error_handler:
+        uLocal.Error_number = Err.Number : uLocal.Error_description = Err.Description : uLocal.Error_source = Err.Source
+        uLocal.Action = uLocal.Action & ": error " & Err.Number & ", " & Err.Description
+        Stop
+        uLocal.Error_count += 1 : uLocal.Status = "Failed" : uLocal.Success = udtBoolean_extended.False_
+        If tStream IsNot Nothing Then tStream.Close() : tStream = Nothing
+        Resume Exit_point
+
+Exit_point:
+        If uLocal.Status = "Cancelled" Or uLocal.Status = "Failed" Then uLocal.Status = "Failed" : uLocal.Success = udtBoolean_extended.False_ Else uLocal.Status = "Completion"
+        Log_write(uLocal, 0, False)
+        uOp.Subr = ""
+        If uLocal.Success = udtBoolean_extended.True_ Then uOp.Success = True Else uOp.Success = False
+
+    End Sub
+
+    ''' <summary>
+    ''' Writes gMusic.Track_* as an ID3v2.3 tag at the front of gMusic.File_original_full_name:
+    ''' TPE1 artist, TALB album, TYER year, TRCK track number, TIT2 title, COMM comment (language
+    ''' "eng", empty description) and TCON genre, leaving out blank values. An ID3v2 tag already
+    ''' there, of any version and with its v2.4 footer if it has one, is replaced whole; the audio
+    ''' and an ID3v1 tag at the end are kept. Text is ISO-8859-1 where it fits, otherwise UTF-16
+    ''' with a byte order mark. The new file is written beside the old one as "*.tag.tmp" and then
+    ''' takes its place. The outcome is in uOp.Success.
+    ''' </summary>
+    Public Sub Mp3_tag_v2_set()
+
+        Dim uLocal As udtLocals = Nothing
+        Dim tFile_bytes() As Byte
+        Dim tOld_tag_length As Integer = 0
+        Dim tFrames As New System.IO.MemoryStream
+        Dim tOutput As System.IO.FileStream = Nothing
+        Dim tTemp_file As String = ""
+        Dim tSize As Integer
+        ' One frame: the 4-character id, the size (plain big-endian in v2.3, unlike the tag size),
+        ' two zero flag bytes, then the text encoding byte (0 ISO-8859-1, 1 UTF-16) and the text.
+        ' COMM has the language and an empty, terminated description before its text. The frame
+        ' goes on the end of tInto. It captures no variable, which On Error would not allow.
+        Dim Frame_add = Sub(tInto As System.IO.MemoryStream, tId As String, tText As String)
+                            Dim tLatin_1 As System.Text.Encoding = System.Text.Encoding.GetEncoding(28591)
+                            Dim tBody As New System.IO.MemoryStream
+                            Dim tBytes() As Byte
+                            Dim tUnicode As Boolean
+                            tText = Trim(tText & "")
+                            If tText <> "" Then
+                                tUnicode = tLatin_1.GetString(tLatin_1.GetBytes(tText)) <> tText
+                                tBody.WriteByte(If(tUnicode, CByte(1), CByte(0)))
+                                If tId = "COMM" Then
+                                    tBody.Write(tLatin_1.GetBytes("eng"), 0, 3)
+                                    If tUnicode Then tBody.Write(New Byte() {&HFF, &HFE, 0, 0}, 0, 4) Else tBody.WriteByte(0)
+                                End If
+                                If tUnicode Then
+                                    tBytes = System.Text.Encoding.Unicode.GetPreamble()
+                                    tBody.Write(tBytes, 0, tBytes.Length)
+                                    tBytes = System.Text.Encoding.Unicode.GetBytes(tText)
+                                Else
+                                    tBytes = tLatin_1.GetBytes(tText)
+                                End If
+                                tBody.Write(tBytes, 0, tBytes.Length)
+                                tInto.Write(tLatin_1.GetBytes(tId), 0, 4)
+                                tInto.Write(New Byte() {CByte((tBody.Length >> 24) And &HFF), CByte((tBody.Length >> 16) And &HFF), CByte((tBody.Length >> 8) And &HFF), CByte(tBody.Length And &HFF), 0, 0}, 0, 6)
+                                tInto.Write(tBody.ToArray(), 0, CInt(tBody.Length))
+                            End If
+                        End Sub
+
+        uLocal.Subr = "Mp3 tag v2 set"
+        uOp.Subr = uLocal.Subr
+        uLocal.Status = "Initiation"
+
+        On Error GoTo Error_handler
+
+        uLocal.Action = "Read file"
+        tFile_bytes = System.IO.File.ReadAllBytes(gMusic.File_original_full_name)
+
+        uLocal.Action = "Find ID3v2 tag"
+        ' "ID3", version, revision, flags, then the size as four 7-bit bytes, not counting the
+        ' 10-byte header.
+        If tFile_bytes.Length >= 10 Then
+            If tFile_bytes(0) = Asc("I") And tFile_bytes(1) = Asc("D") And tFile_bytes(2) = Asc("3") And
+               tFile_bytes(6) < &H80 And tFile_bytes(7) < &H80 And tFile_bytes(8) < &H80 And tFile_bytes(9) < &H80 Then
+                tOld_tag_length = 10 + ((CInt(tFile_bytes(6)) << 21) Or (CInt(tFile_bytes(7)) << 14) Or (CInt(tFile_bytes(8)) << 7) Or CInt(tFile_bytes(9)))
+                ' Version 2.4 may end the tag with a 10-byte footer, flagged by bit 4.
+                If tFile_bytes(3) = 4 And (tFile_bytes(5) And &H10) <> 0 Then tOld_tag_length += 10
+                If tOld_tag_length > tFile_bytes.Length Then
+                    Stop
+                    uLocal.Action = "The ID3v2 tag found is longer than the file"
+                    uLocal.Error_count += 1 : uLocal.Status = "Failed" : uLocal.Success = udtBoolean_extended.False_
+                    GoTo Exit_point
+                End If
+            End If
+        End If
+
+        uLocal.Action = "Build tag"
+        Frame_add(tFrames, "TPE1", gMusic.Track_artist)
+        Frame_add(tFrames, "TALB", gMusic.Track_album)
+        Frame_add(tFrames, "TYER", gMusic.Track_year)
+        Frame_add(tFrames, "TRCK", gMusic.Track_number)
+        Frame_add(tFrames, "TIT2", gMusic.Track_title)
+        Frame_add(tFrames, "COMM", gMusic.Track_comment)
+        Frame_add(tFrames, "TCON", gMusic.Track_genre)
+        tSize = CInt(tFrames.Length)
+
+        uLocal.Action = "Write file"
+        tTemp_file = gMusic.File_original_full_name & ".tag.tmp"
+        tOutput = New System.IO.FileStream(tTemp_file, System.IO.FileMode.Create, System.IO.FileAccess.Write, System.IO.FileShare.None)
+        ' With every value blank there is no frame, and no tag is written; an old one still goes.
+        If tSize > 0 Then
+            tOutput.Write(New Byte() {Asc("I"), Asc("D"), Asc("3"), 3, 0, 0,
+                                      CByte((tSize >> 21) And &H7F), CByte((tSize >> 14) And &H7F), CByte((tSize >> 7) And &H7F), CByte(tSize And &H7F)}, 0, 10)
+            tOutput.Write(tFrames.ToArray(), 0, tSize)
+        End If
+        tOutput.Write(tFile_bytes, tOld_tag_length, tFile_bytes.Length - tOld_tag_length)
+        tOutput.Close() : tOutput = Nothing
+
+        uLocal.Action = "Replace file"
+        System.IO.File.Delete(gMusic.File_original_full_name)
+        System.IO.File.Move(tTemp_file, gMusic.File_original_full_name)
+        tTemp_file = ""
+
+        uLocal.Success = udtBoolean_extended.True_
+        GoTo Exit_point
+
+Error_handler:
+        uLocal.Error_number = Err.Number : uLocal.Error_description = Err.Description : uLocal.Error_source = Err.Source
+        uLocal.Action = uLocal.Action & ": error " & Err.Number & ", " & Err.Description
+        Stop
+        uLocal.Error_count += 1 : uLocal.Status = "Failed" : uLocal.Success = udtBoolean_extended.False_
+        If tOutput IsNot Nothing Then tOutput.Close() : tOutput = Nothing
+        ' The temporary file goes only while the original is still there.
+        If tTemp_file <> "" Then
+            If System.IO.File.Exists(gMusic.File_original_full_name) And System.IO.File.Exists(tTemp_file) Then System.IO.File.Delete(tTemp_file)
+        End If
+        Resume Exit_point
+
+Exit_point:
+        If uLocal.Status = "Cancelled" Or uLocal.Status = "Failed" Then uLocal.Status = "Failed" : uLocal.Success = udtBoolean_extended.False_ Else uLocal.Status = "Completion"
+        Log_write(uLocal, 0, False)
+        uOp.Subr = ""
+        If uLocal.Success = udtBoolean_extended.True_ Then uOp.Success = True Else uOp.Success = False
+
+    End Sub
+
+#End Region
+
     ''' <summary>
     ''' Parses the selected row's new name into artist, title and album, checks that the original
     ''' file exists, then reads its MP3 tags.

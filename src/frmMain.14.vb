@@ -97,22 +97,22 @@ Partial Public Class frmMain
             ' "Queen" and title "Bohemian Rhapsody".
             If InStr(gMusic.File_new_name, ",") > 0 Then
 
-                gMusic.Track_artist = Trim(Left(gMusic.File_new_name, InStr(gMusic.File_new_name, ",") - 1))
+                gMusic.Track_artist = Trim(Strings.Left(gMusic.File_new_name, InStr(gMusic.File_new_name, ",") - 1))
                 gMusic.Track_title = Trim(Mid(gMusic.File_new_name, InStr(gMusic.File_new_name, ",") + 1))
 
             ElseIf InStr(gMusic.File_new_name, " - ") > 0 Then
 
-                gMusic.Track_artist = Trim(Left(gMusic.File_new_name, InStr(gMusic.File_new_name, " - ") - 1))
+                gMusic.Track_artist = Trim(Strings.Left(gMusic.File_new_name, InStr(gMusic.File_new_name, " - ") - 1))
                 gMusic.Track_title = Trim(Mid(gMusic.File_new_name, InStr(gMusic.File_new_name, " - ") + 1))
 
             ElseIf InStr(gMusic.File_new_name, "- ") > 0 Then
 
-                gMusic.Track_artist = Trim(Left(gMusic.File_new_name, InStr(gMusic.File_new_name, "- ") - 1))
+                gMusic.Track_artist = Trim(Strings.Left(gMusic.File_new_name, InStr(gMusic.File_new_name, "- ") - 1))
                 gMusic.Track_title = Trim(Mid(gMusic.File_new_name, InStr(gMusic.File_new_name, "- ") + 1))
 
             ElseIf InStr(gMusic.File_new_name, "-") > 0 Then
 
-                gMusic.Track_artist = Trim(Left(gMusic.File_new_name, InStr(gMusic.File_new_name, "-") - 1))
+                gMusic.Track_artist = Trim(Strings.Left(gMusic.File_new_name, InStr(gMusic.File_new_name, "-") - 1))
                 gMusic.Track_title = Trim(Mid(gMusic.File_new_name, InStr(gMusic.File_new_name, "-") + 1))
 
             ElseIf gMusic.Track_title = "" Then
@@ -148,7 +148,7 @@ Partial Public Class frmMain
 
         ' The match is case-sensitive and runs before title casing. "The Beatles" becomes
         ' "Beatles, The".
-        If Left(gMusic.Track_artist, 4) = "The " Then
+        If Strings.Left(gMusic.Track_artist, 4) = "The " Then
 
             gMusic.Track_artist = Mid(gMusic.Track_artist, 5) & ", The"
 
@@ -176,13 +176,13 @@ Partial Public Class frmMain
         ' "(Extended Version)". For example "Yesterday (Help!)" gives album "Help!" and title
         ' "Yesterday". Only text up to the first ")" is kept.
         If InStr(gMusic.Track_title, "(") > 0 Then
-            If Right(gMusic.Track_title, 1) = ")" Then
+            If Strings.Right(gMusic.Track_title, 1) = ")" Then
                 If InStr(gMusic.Track_title, "(Extended Version)") = 0 Then
                     If gMusic.Track_album = "" Then
 
                         gMusic.Track_album = Mid(gMusic.Track_title, InStr(gMusic.Track_title, "(") + 1, 999)
-                        gMusic.Track_album = Left(gMusic.Track_album, InStr(gMusic.Track_album, ")") - 1)
-                        gMusic.Track_title = Trim(Left(gMusic.Track_title, InStr(gMusic.Track_title, "(") - 1))
+                        gMusic.Track_album = Strings.Left(gMusic.Track_album, InStr(gMusic.Track_album, ")") - 1)
+                        gMusic.Track_title = Trim(Strings.Left(gMusic.Track_title, InStr(gMusic.Track_title, "(") - 1))
 
                     End If
 
@@ -231,7 +231,7 @@ Partial Public Class frmMain
                         gMusic.Track_title = Mid(gMusic.Track_title, Len(gMusic.Track_album) + 3)
 
                     End If
-                    If Left(gMusic.Track_title, 1) = "," Then
+                    If Strings.Left(gMusic.Track_title, 1) = "," Then
 
                         gMusic.Track_title = Mid(gMusic.Track_title, 2)
 
