@@ -33,7 +33,13 @@ Public uLog As udtLog
 ''' null.
 ''' </summary>
 Public Declare Function Get_this_user_fn Lib "advapi32.dll" Alias "GetUserNameA" (ByVal lpBuffer As String, ByRef nSize As Integer) As Integer
-Public Declare Function Get_system_metrics_fn Lib "user32" Alias "GetSystemMetrics" (ByVal nIndex As Integer) As Integer
+''' <summary>
+''' GetSystemMetrics of user32 for SM_CXSCREEN (0) and SM_CYSCREEN (1), the primary screen's size in
+''' pixels, read through Windows Forms: user32 is not on every machine the program runs on.
+''' </summary>
+Public Function Get_system_metrics_fn(ByVal nIndex As Integer) As Integer
+    Return If(nIndex = 0, Screen.PrimaryScreen.Bounds.Width, Screen.PrimaryScreen.Bounds.Height)
+End Function
 
 Public Const cDeclarations_common_version As Date = #5/22/2021#
 

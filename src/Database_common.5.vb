@@ -270,8 +270,9 @@ Exit_sub_:
         Dim uLoc As New udtLocals : uLoc.Subr = "Preferences write"
         Dim Start_maximised As Boolean
 
-        If Not uApp.Preferences_loaded Or Not uOp.Form_loaded Then Exit Sub
-        If Not (uUser.Preferences_changed) Then Exit Sub
+        ' Nothing to write yet, or nothing changed, is no failure: the changes are written later.
+        If Not uApp.Preferences_loaded Or Not uOp.Form_loaded Then uOp.Success = True : Exit Sub
+        If Not (uUser.Preferences_changed) Then uOp.Success = True : Exit Sub
         If uApp.Terminating >= ENUM_TERMINATING.Form_closing Then GoTo Exit_sub
         ' The error handler calls this sub again. When the last error already came from here, it
         ' stops instead of looping.

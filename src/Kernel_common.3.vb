@@ -153,7 +153,7 @@ Skip_Appdata_path_check:
         'Display.
         frmMain.txtDiagnostic_result_append(udtLocals.Subr & ": check Prog_file path, " & udtFile.File_path & ".")
         'Check if directory exists.
-        If Dir(udtFile.File_path, FileAttribute.Directory) = "" Then
+        If Not IO.Directory.Exists(udtFile.File_path) Then ' Dir misses a folder at the root of the drive under Mono.
             'Action.
             udtLocals.Action = "Create Prog_file_path"
             'Set directory.

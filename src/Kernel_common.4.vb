@@ -393,7 +393,7 @@ exit_infinite_loop:
         uOp.Subr = Locals.Subr
 
         ' Skips both prompts, but the call is still finalized and logged.
-        If uUser.First_run_wizard Then GoTo exit_infinite_loop   ' If first run, no need to do this check
+        If uUser.First_run_wizard Or uApp.First_run_in_progress Then GoTo exit_infinite_loop   ' If first run, no need to do this check
 
         ' Do the run count initial read if necessary to obtain the count from the log table
         If uApp.Run_count.Count = 0 Then

@@ -274,11 +274,11 @@ Public Class frmDialogue
                     cboDialogue_response.Focus()
                 Case udtDialogue_types.Ok_or_Cancel
                     cboDialogue_response.SelectedIndex = -1
+                    btnDialogue_cancel_button.Visible = True
                     btnDialogue_okay_button.Focus()
                 Case udtDialogue_types.Okay_only
                     cboDialogue_response.Items.Clear()
                     cboDialogue_response.SelectedIndex = -1
-                    btnDialogue_cancel_button.Visible = True
                     btnDialogue_okay_button.Focus()
                 Case udtDialogue_types.Yes_or_no
                     txtDialogue_response.Visible = False

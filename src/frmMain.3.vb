@@ -63,7 +63,9 @@ Partial Public Class frmMain
         If uApp.Startup_sequence < StartupSequenceType.Preset_form_locations Then ' 2.
             tLocals.Action = "Set form position"
             ' CInt rounds to the nearest integer and raises an overflow error, trapped above, for
-            ' values outside the Integer range.
+            ' values outside the Integer range. All four at 0 means no layout was saved yet, and the
+            ' designer's bounds stay.
+            If uUser.Main_top = 0 And uUser.Main_left = 0 And uUser.Main_height = 0 And uUser.Main_width = 0 Then GoTo Maximise
             Me.Top = CInt(uUser.Main_top)
             ' Applies only when the stored left edge is exactly 0, and it overwrites
             ' uUser.Main_left, not just the form position.
@@ -76,6 +78,7 @@ Partial Public Class frmMain
 
             ' Maximised after the bounds are set, so restoring the window returns to the stored
             ' size and position.
+Maximise:
             If uUser.Start_maximised Then
                 WindowState = FormWindowState.Maximized
             End If

@@ -42,6 +42,8 @@ Partial Public Class frmMain
                 'Response in class variables.
             Case udtDialogue_types.Text_box
                 uDialogue.Response_str = Trim(Top_dialogue_txtResponse.Text)
+            Case udtDialogue_types.Okay_only, udtDialogue_types.Okay_cancel, udtDialogue_types.Yes_no
+                ' The answer is the button itself: OK (Yes) here, Cancel (No) in the Cancel handler.
             Case Else
                 Stop
         End Select
@@ -135,6 +137,8 @@ Partial Public Class frmMain
 
                 uReg.Message_reported = True
                 Register(uDialogue.Response_str)
+                ' As after "Registration": a dialogue opened by Register keeps its state.
+                If uDialogue.Active Then GoTo Exit_sub
 
             Case "Form load"
                 uApp.Terminating += 1 'Form Load failed. Terminate.

@@ -28,3 +28,5 @@ Imports System.Runtime.InteropServices
 ' cKernel_version, 2021-05-23.
 <Assembly: AssemblyVersion("1.0.20.0")>
 <Assembly: AssemblyFileVersion("1.0.20.0")>
+
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Template.Tests")>
