@@ -1,7 +1,7 @@
 #!/bin/bash
 # Builds Template and starts it under Mono, set up as an installer would set up this machine:
 #   ./start.sh          starts the program (under Xvfb when there is no display)
-#   ./start.sh test     builds and runs every test
+#   ./start.sh test     builds and runs every test (more arguments go to dotnet test, e.g. --filter X)
 set -e
 cd "$(dirname "$0")"
 root=$PWD
@@ -20,7 +20,7 @@ fi
 
 # The local mail service (stubs/mail-service) that stands in for the program's mail server.
 export TEMPLATE_SMTP_SERVER=localhost
-export TEMPLATE_MAIL_DIR="${TEMPLATE_MAIL_DIR:-$HOME/.local/share/template-mail}"
+export TEMPLATE_MAIL_DIR="${TEMPLATE_MAIL_DIR:-/tmp/template-mail}"
 export MAIL_SERVICE_CERT_DIR="$root/.mail-service"
 stubs/mail-service trust > /dev/null
 if ! (exec 3<>/dev/tcp/127.0.0.1/587) 2> /dev/null; then
@@ -34,7 +34,7 @@ export MONO_IOMAP=all
 export PATH="$root/stubs:$PATH"
 
 if [ "$1" = test ]; then
-    xvfb-run -a -s "-screen 0 1280x1024x24" dotnet test tests -nologo
+    xvfb-run -a -s "-screen 0 1280x1024x24" dotnet test tests -nologo "${@:2}"
 elif [ -n "$DISPLAY" ]; then
     exec mono src/bin/Debug/Template.exe
 else

@@ -657,7 +657,8 @@ exit_infinite_loop:
         Else
 
             ' Specifics under test
-            If uUser.Speech = 0 Or tSpeech_level = 0 Or tSpeech_level < uUser.Speech Then GoTo exit_subroutine
+            ' Not speaking at this level, or with speech muted, is no failure.
+            If uUser.Speech = 0 Or tSpeech_level = 0 Or tSpeech_level < uUser.Speech Then Locals.Success = udtBoolean_extended.True_ : GoTo exit_subroutine
 
 ' With Speech 2, calls at levels 2 and above speak, and level 1 is silent. The handler is armed
 ' only after these early exits.

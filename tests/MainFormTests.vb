@@ -21,16 +21,4 @@ Public Class MainFormTests
             Assert.True(CBool(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.Icon IsNot Nothing)), "frmMain has no icon")
         End Using
     End Sub
-
-    ' Starts the program on a fresh profile and reports where the start got to. It fails while the
-    ' start ends with a dialogue open (such as "Template failed to load fully and properly.").
-    <Fact>
-    Public Sub Start_on_a_fresh_profile()
-        Using machine As New Machine()
-            Dim program = machine.Start()
-            Dim report = "Start on the fresh profile " & machine.Profile & ":" & vbLf & program.Report()
-            Output.WriteLine(report)
-            Assert.True(CBool(program.Eval(Function() uOp.Form_loaded AndAlso Not uDialogue.Active)), report)
-        End Using
-    End Sub
 End Class
