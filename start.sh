@@ -21,7 +21,7 @@ fi
 # The local mail service (stubs/mail-service) that stands in for the program's mail server.
 export TEMPLATE_SMTP_SERVER=localhost
 export TEMPLATE_MAIL_DIR="${TEMPLATE_MAIL_DIR:-/tmp/template-mail}"
-export MAIL_SERVICE_CERT_DIR="$root/.mail-service"
+export MAIL_SERVICE_CERT_DIR="${MAIL_SERVICE_CERT_DIR:-/tmp/template-mail-service}"
 stubs/mail-service trust > /dev/null
 if ! (exec 3<>/dev/tcp/127.0.0.1/587) 2> /dev/null; then
     mkdir -p "$TEMPLATE_MAIL_DIR"
