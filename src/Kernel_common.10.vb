@@ -86,7 +86,7 @@ Partial Module Kernel_common
         Sound_alert(False)
 
         'if the source isn't the email sub (which calls this one) then try to email the error file and its source if possible
-        If uOp.Called_from <> "Email the error file" And Not uMachine.Development_machine Then
+        If lOp_sub_name <> "Email the error file" And Not uMachine.Development_machine Then
             ' Appdata_email sets Called_from to its own name and clears Subr, so Subr is restored
             ' after it.
             Appdata_email()

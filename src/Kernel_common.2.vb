@@ -428,6 +428,7 @@ GetOut:
                 Else
 
                     Locals.Steps_completed = Locals.Steps_completed + 1
+                    Call frmMain.txtDiagnostic_result_append(" Passed." & vbNewLine)
 
                 End If
 

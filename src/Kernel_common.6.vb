@@ -85,7 +85,7 @@ Partial Module Kernel_common
         'REF: http://msdn.microsoft.com/en-us/library/windows/desktop/aa394239(v=vs.85).aspx
         '       Win32_ComputerSystem
 
-        If uApp.Environment_dump_completed_date = Date.Today Then
+        If uApp.Environment_dump_completed_date = Date.Today And Dir(uMachine.Environment_dump) <> "" Then
             'Right thing done today.
             uLocal.Success = udtBoolean_extended.True_
         Else

@@ -18,6 +18,8 @@ Partial Public Class frmMain
         Stop
 
         uOp.Subr = "cboMemory_query_subr_SelectedIndexChanged"
+        ' A choice made by the user starts the event; Database_general fails without one.
+        If uOp.Event_ = "" Then uOp.Event_ = uOp.Subr
 
         cboMemory_query_action.Items.Clear()
         txtMemory_query_result.Text = ""
@@ -45,9 +47,10 @@ Partial Public Class frmMain
 
         ' Items.Clear left the index at -1, so selecting item 0 raises SelectedIndexChanged on the
         ' action list and runs the date query straight away. When no non-empty action was found
-        ' the list is empty and index 0 throws ArgumentOutOfRangeException.
-        cboMemory_query_action.SelectedIndex = 0
+        ' the list is empty and nothing is selected.
+        If cboMemory_query_action.Items.Count > 0 Then cboMemory_query_action.SelectedIndex = 0
         cboMemory_query_action.Focus()
+        If uOp.Event_ = "cboMemory_query_subr_SelectedIndexChanged" Then uOp.Event_ = ""
     End Sub
     ''' <summary>
     ''' Lists the dates and times on which the chosen Subr and action were logged, ordered so the
@@ -61,6 +64,7 @@ Partial Public Class frmMain
         Stop
 
         Local.Subr = "cboMemory_query_action_SelectedIndexChanged"
+        If uOp.Event_ = "" Then uOp.Event_ = Local.Subr
 
         Local.Action = "Execute query"
         txtMemory_query_result.Text = ""
@@ -68,8 +72,8 @@ Partial Public Class frmMain
         uMemory.Table_name = uTables.Log
         If rdoMemory_query_when.Checked Then
             Local.Action = "Sql build select"
-            ' The brackets keep the column names Date and Time from being read as reserved words.
-            uMemory.Cmd_str = "SELECT [Date], [Time] " & vbCr
+            ' The log table's columns are Date_ and Time_ (Memory_define_Log).
+            uMemory.Cmd_str = "SELECT Date_, Time_ " & vbCr
             uMemory.Cmd_str = uMemory.Cmd_str & "FROM " & uMemory.Table_name & " WHERE" & vbCr
             ' Both values are quoted with doubled single quotes for the same reason as the action
             ' list query.
@@ -78,11 +82,11 @@ Partial Public Class frmMain
             ' The combo text must match "First time" or "Last time" exactly; any other text ends
             ' as a failure with no query run.
             If cboMemory_query_time.Text = "First time" Then
-                uMemory.Cmd_str = uMemory.Cmd_str & "ORDER BY Date, Time"
+                uMemory.Cmd_str = uMemory.Cmd_str & "ORDER BY Date_, Time_"
             ElseIf cboMemory_query_time.Text = "Last time" Then
                 ' Descending order puts the latest occurrence in the first row, so the first
                 ' result line always answers the chosen question.
-                uMemory.Cmd_str = uMemory.Cmd_str & "ORDER BY Date DESC, Time DESC"
+                uMemory.Cmd_str = uMemory.Cmd_str & "ORDER BY Date_ DESC, Time_ DESC"
             Else
                 Stop
                 Local.Error_count += 1
@@ -91,7 +95,11 @@ Partial Public Class frmMain
                 GoTo Finished
             End If
         ElseIf rdoMemory_query_how_many.Checked Then
-            Stop
+            Local.Action = "Sql build count"
+            uMemory.Cmd_str = "SELECT COUNT(*) AS Times " & vbCr
+            uMemory.Cmd_str = uMemory.Cmd_str & "FROM " & uMemory.Table_name & " WHERE" & vbCr
+            uMemory.Cmd_str = uMemory.Cmd_str & "Subr  ='" & Replace(cboMemory_query_subr.Text, "'", "''") & "' AND" & vbCr
+            uMemory.Cmd_str = uMemory.Cmd_str & "Action='" & Replace(cboMemory_query_action.Text, "'", "''") & "'"
         Else
             Stop
         End If
@@ -116,19 +124,28 @@ Partial Public Class frmMain
         ' Cleared after reading, so a later check does not see this query's result.
         uOp.Success = False
 
+        If rdoMemory_query_how_many.Checked Then
+            ' The count is the number of records found, so status label 2 shows it too.
+            uMemory.Rows_affected = uMemory.Dataset.Tables(uMemory.Table_name).Rows(0)("Times")
+            txtMemory_query_result.Text = uMemory.Rows_affected & " times."
+            Statuslabel2_set("", Nothing)
+            Local.Success = udtBoolean_extended.True_
+            GoTo Finished
+        End If
+
         Statuslabel2_set("", Nothing)
         uApp.Progressbar_show = True
         ' Steps are counted in hundreds of rows, so 450 rows add 4.5 to the total.
         uApp.Progressbar_steps_total += uMemory.Rows_affected / 100
         For Ndx = 0 To uMemory.Rows_affected - 1
             Local.Action = "Dataset read"
-            Search.Keyword = "Date"
+            Search.Keyword = "Date_"
             If Not IsDBNull(uMemory.Dataset.Tables(uMemory.Table_name).Rows(Ndx)(Search.Keyword)) Then
                 If uApp.Debug Then Local.Msg = CStr(uMemory.Dataset.Tables(uMemory.Table_name).Rows(Ndx)(Search.Keyword))
                 ' Each result line reads "date, time." with the time trimmed; the date text
                 ' follows the current culture.
                 txtMemory_query_result.Text = txtMemory_query_result.Text & uMemory.Dataset.Tables(uMemory.Table_name).Rows(Ndx)(Search.Keyword) & ", "
-                txtMemory_query_result.Text = txtMemory_query_result.Text & Trim(uMemory.Dataset.Tables(uMemory.Table_name).Rows(Ndx)("Time")) & "."
+                txtMemory_query_result.Text = txtMemory_query_result.Text & Trim(uMemory.Dataset.Tables(uMemory.Table_name).Rows(Ndx)("Time_")) & "."
                 txtMemory_query_result.Text = txtMemory_query_result.Text & vbNewLine
             End If
             ' The progress bar advances once per 100 rows, at Ndx 0, 100, 200 and so on; 450 rows
@@ -156,6 +173,7 @@ Finished:
         ' Hidden before the refresh call so the refresh sees the bar as hidden.
         uApp.Progressbar_show = False
         ToolStripProgressBar1_set(True)
+        If uOp.Event_ = Local.Subr Then uOp.Event_ = ""
     End Sub
     Private Sub MonthCalendar1_DateChanged(ByVal sender As Object, ByVal e As DateRangeEventArgs) Handles MonthCalendar1.DateChanged
         Stop

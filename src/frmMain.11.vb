@@ -368,7 +368,13 @@ Partial Public Class frmMain
         Dim info As PropertyInfo = infos(ii)
         ' PowerStatus is an object with its own properties rather than a single value, so its row
         ' shows a pointer to the text box instead of a value.
-        Dim value As Object = info.GetValue(SystemInformation.PowerStatus, Nothing)
+        Dim value As Object = Nothing
+        Try
+          value = info.GetValue(SystemInformation.PowerStatus, Nothing)
+        Catch ex As NotImplementedException
+          ' Mono's Windows Forms has no power status on this platform; the row still points to
+          ' the text box.
+        End Try
         objOutput = "(See text box for details.)"
       Next
     Else

@@ -582,7 +582,7 @@ Partial Public Class frmMain
 
             Database_general(uMemory)
             uOp.Subr = uLoc.Subr
-            If Not uMemory.Success Then
+            If Not uOp.Success Then
                 Debugger.Break()
                 uLoc.Error_count = uLoc.Error_count + 1
                 uLoc.Success = udtBoolean_extended.False_
@@ -678,7 +678,11 @@ finished:
         ' CheckedChanged also fires on unchecking; the list is only loaded when the button becomes
         ' checked.
         If rdoMemory_query_how_many.Checked Then
+            uLoc.Subr = "rdoMemory_query_how_many_CheckedChanged"
+            If uOp.Event_ = "" Then uOp.Event_ = uLoc.Subr
             cboMemory_query_time.Enabled = True
+            ' The list is loaded afresh, so the sub-routines from the preparation are not doubled.
+            cboMemory_query_subr.Items.Clear()
 
             uMemory.Table_name = uTables.Log
             uMemory.Cmd_str = "SELECT DISTINCT Subr" & vbCr
@@ -700,14 +704,15 @@ finished:
                     uMemory.Table_name).Rows(i)(uSearch.Keyword))
                 End If
             Next i
+            If uOp.Event_ = uLoc.Subr Then uOp.Event_ = ""
         End If
     End Sub
     Private Sub cboMemory_query_time_SelectedIndexChanged(ByVal sender As System.Object, _
     ByVal e As System.EventArgs) Handles cboMemory_query_time.SelectedIndexChanged
 
         ' Changing the time choice reruns the action filter handler, with this event's sender and
-        ' arguments.
-        cboMemory_query_action_SelectedIndexChanged(sender, e)
+        ' arguments, once a sub-routine and an action are chosen.
+        If cboMemory_query_subr.Text <> "" And cboMemory_query_action.Text <> "" Then cboMemory_query_action_SelectedIndexChanged(sender, e)
 
     End Sub
 #End Region
