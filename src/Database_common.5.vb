@@ -173,6 +173,7 @@ Select_row:
             uSearch.Keyword = "Main_height" : If Has_value(tRow, uSearch.Keyword) Then uUser.Main_height = CShort(tRow.Item(uSearch.Keyword))
             uSearch.Keyword = "Main_width" : If Has_value(tRow, uSearch.Keyword) Then uUser.Main_width = CShort(tRow.Item(uSearch.Keyword))
             uSearch.Keyword = "Min_sys_tray" : If Has_value(tRow, uSearch.Keyword) Then uUser.Min_sys_tray = CBool(tRow.Item(uSearch.Keyword))
+            uSearch.Keyword = "Speech" : If Has_value(tRow, uSearch.Keyword) Then uUser.Speech = CInt(tRow.Item(uSearch.Keyword))
             uSearch.Keyword = "Start_maximised" : If Has_value(tRow, uSearch.Keyword) Then uUser.Start_maximised = CBool(tRow.Item(uSearch.Keyword))
             uSearch.Keyword = "Start_home_tab" : If Has_value(tRow, uSearch.Keyword) Then uUser.Start_home_tab = CType(CInt(tRow.Item(uSearch.Keyword)), udtStandard_off_on)
             uSearch.Keyword = "Tab_last" : If Has_value(tRow, uSearch.Keyword) Then If CStr(tRow.Item(uSearch.Keyword)) <> "" Then uUser.Tab_last = CStr(tRow.Item(uSearch.Keyword))
@@ -352,6 +353,7 @@ Exit_sub_:
             uDb.Cmd_str &= "Main_height                      =" & CInt(uUser.Main_height) & ", " & vbCr
             uDb.Cmd_str &= "Main_width                       =" & CInt(uUser.Main_width) & ", " & vbCr
             uDb.Cmd_str &= "Min_sys_tray                     =" & uUser.Min_sys_tray & ", " & vbCr
+            uDb.Cmd_str &= "Speech                           =" & uUser.Speech & ", " & vbCr
             ' Start_maximised is False unless the form is maximised right now. The Main_* bounds
             ' are saved either way.
             If frmMain.WindowState = FormWindowState.Maximized Then

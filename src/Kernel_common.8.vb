@@ -61,9 +61,9 @@ Partial Module Kernel_common
                 End If
             End If
 
-            ' Only backslash paths are filled in. Any other delimiter exits through L0 with the
-            ' result still False.
-            If tFile.Path_delimiter = "\" Then
+            ' Paths with either delimiter are filled in (Mono's file lists give "/"). A name with
+            ' neither exits through L0 with the result still False.
+            If tFile.Path_delimiter <> "" Then
                 If Not (Di_FileInfo Is Nothing) Then
                     tFile.File_attributes = Di_FileInfo.Attributes
                     tFile.File_creation_time = Di_FileInfo.CreationTime

@@ -31,10 +31,13 @@ Partial Module Kernel_common
                 ' Email has been sent.
                 If uOp.Event_ = "" Then uOp.Event_ = Locals.Subr
                 uReg.Code_sent = True
-                uReg.Trial_30_day_from_date = DateTime.Today
                 uReg.Trial_30_day = True
                 uUser.Preferences_changed = True
-                Preferences_write_one("Reg_30_day_trial_from_date", DateTime.Today)
+                ' The trial starts with the first request; a request sent again does not restart it.
+                If uReg.Trial_30_day_from_date = Nothing Then
+                    uReg.Trial_30_day_from_date = DateTime.Today
+                    Preferences_write_one("Reg_30_day_trial_from_date", DateTime.Today)
+                End If
                 Locals.Success = udtBoolean_extended.True_
             Else
                 ' Email sending failed. 

@@ -62,6 +62,9 @@ Public Sub Internet_connection_check(Optional ByVal tUrl As String = Nothing)
   Dim L As New udtLocals
 
   L.Subr = "Internet connection check"
+  ' An error its caller is still handling (Email_smtp_send_fn calls this from its Catch) is not
+  ' this check's own: left in Err, it is reported below and mailed, and that mail fails again.
+  Err.Clear()
 
 
   '++++++++++++++++++++++++++++++++++++++++++++++++( Variables )=================================

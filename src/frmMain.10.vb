@@ -265,13 +265,16 @@ Finished:
         txtSettings_currency_symbol.Text = uActive.Currency_symbol
         txtSettings_currency_format.Text = uActive.Currency_format
 
-        cboSettings_date_format.Items.Add("yyyy.MM.dd")
-        cboSettings_date_format.Items.Add("yyyy/MM/dd")
-        cboSettings_date_format.Items.Add("dd.MM.yyyy")
-        cboSettings_date_format.Items.Add("dd-MM-yyyy")
-        ' Useful for UK, USA.
-        cboSettings_date_format.Items.Add("dd/MM/yyyy")
-        cboSettings_date_format.Items.Add("MM/dd/yyyy")
+        ' The date format list, like the country list, is filled only once.
+        If cboSettings_date_format.Items.Count = 0 Then
+            cboSettings_date_format.Items.Add("yyyy.MM.dd")
+            cboSettings_date_format.Items.Add("yyyy/MM/dd")
+            cboSettings_date_format.Items.Add("dd.MM.yyyy")
+            cboSettings_date_format.Items.Add("dd-MM-yyyy")
+            ' Useful for UK, USA.
+            cboSettings_date_format.Items.Add("dd/MM/yyyy")
+            cboSettings_date_format.Items.Add("MM/dd/yyyy")
+        End If
         cboSettings_date_format.Text = CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern
 
         Local.Action = "Set theme"
@@ -307,8 +310,9 @@ Finished:
             lblSettings_registration_status.Text &= "Seer is free. No registration is required."
         ElseIf uReg.Registered Then
             lblSettings_registration_status.Text &= uApp.App_name & " is registered with GalnoTor Systems."
-        ElseIf uReg.Trial_30_day Then
-            ' DateValue drops the time part, leaving only the trial start date.
+        ElseIf uReg.Trial_30_day Or uReg.Trial_30_day_from_date <> Nothing Then
+            ' As in Registration, a kept trial start date is a trial. DateValue drops the time part,
+            ' leaving only the trial start date.
             lblSettings_registration_status.Text &= "This is a trial. You have 30 days from " & CStr(DateValue(CStr(uReg.Trial_30_day_from_date)))
             lblSettings_registration_status.Text &= " to register " & uApp.App_name & " with GalnoTor Systems."
         Else
@@ -476,17 +480,16 @@ Finished:
         If rdoSettings_theme_light.Checked Then
             rdoSettings_theme_dark.Checked = False
             rdoSettings_theme_system.Checked = False
-            uUser.Theme = udtTheme.Light
         End If
         ' This runs for unchecking as well as checking, so switching from one theme to another
-        ' applies the theme twice; uUser.Theme changes only on the checked button.
+        ' applies the theme twice. It only shows the theme: Okay takes it into uUser.Theme, and
+        ' Cancel leaves uUser.Theme as it was.
         Settings_theme_set()
     End Sub
     Private Sub rdoSettings_theme_dark_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles rdoSettings_theme_dark.CheckedChanged
         If rdoSettings_theme_dark.Checked Then
             rdoSettings_theme_light.Checked = False
             rdoSettings_theme_system.Checked = False
-            uUser.Theme = udtTheme.Dark
         End If
         Settings_theme_set()
     End Sub
@@ -494,7 +497,6 @@ Finished:
         If rdoSettings_theme_system.Checked Then
             rdoSettings_theme_light.Checked = False
             rdoSettings_theme_dark.Checked = False
-            uUser.Theme = udtTheme.System
         End If
         Settings_theme_set()
     End Sub
@@ -529,6 +531,9 @@ Finished:
     End Sub
     Private Sub btnSettings_request_registration_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnSettings_request_registration.Click
         uOp.Event_ = "btnSettings_request_registration_Click"
+        ' As Register does for "request": a request the user asks for is sent again, even when one
+        ' was sent before.
+        uReg.Code_sent = False
         Kernel_common.Registration_request()
         uOp.Event_ = ""
     End Sub

@@ -483,7 +483,9 @@ Exit_point:
 
                 '-----------------------------------
 
-                If dgvMusic_naming.Rows.Count >= 1 Then
+                ' Mono raises SelectionChanged also part-way through a change, before the whole row
+                ' is selected; the cells are read by column below.
+                If dgvMusic_naming.SelectedCells.Count >= dgvMusic_naming.ColumnCount Then
 
                     uLocal.Action = "Determine file basic meta-data"
 

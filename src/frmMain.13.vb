@@ -52,10 +52,10 @@ Partial Public Class frmMain
             ' For each subfolder. 
             For Each sFolder In My.Computer.FileSystem.GetDirectories(gMusic.Path_start, FileIO.SearchOption.SearchTopLevelOnly)
                 uFile.File_path = sFolder
-                ' The prefix is removed only for folders under a "Music" subfolder of Path_start.
-                ' For example, "C:\X\Music\Rock" with Path_start "C:\X" gives "Rock". Any other
-                ' folder keeps its full path in the row.
-                Dim sRelative As String = Replace(uFile.File_path, gMusic.Path_start & "\Music\", "")
+                ' The row holds the path from Path_start, as the selection reads it back: each folder
+                ' here is directly under Path_start, so that is the folder's name. For example,
+                ' "C:\X\Rock" with Path_start "C:\X" gives "Rock".
+                Dim sRelative As String = My.Computer.FileSystem.GetName(uFile.File_path)
                 uLocals.Action = "Check " & sRelative
 
                 ' Process the files in this folder.
@@ -63,7 +63,7 @@ Partial Public Class frmMain
                     uFile.File_full_name = sFile
                     If Not File_properties_determine_fn(uFile) Then Diagnostics.Debugger.Break()
 
-                    If uFile.File_extension = "mp3" Or uFile.File_extension = "wma" Then
+                    If uFile.File_extension = ".mp3" Or uFile.File_extension = ".wma" Then
                         Diagnostics.Debugger.Break()
                         If sRelative = "" Then
                             dgvMusic_naming.Rows.Add(uFile.File_name)

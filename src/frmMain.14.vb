@@ -26,9 +26,11 @@ Partial Public Class frmMain
             tGoogle = Replace(tGoogle, " ", "+")
             tGoogle = Replace(tGoogle, ".mp3", "")
 
-            sURI = "www.google.co.nz/search?q=" & tGoogle
+            sURI = "https://www.google.co.nz/search?q=" & tGoogle
 
-            Process.Start(sURI)
+            ' Mono 6.8 never hands an address on to the desktop's opener (its ShellExecute ends
+            ' before it starts xdg-open), so on Unix xdg-open is started by name.
+            If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & sURI & """") Else Process.Start(sURI)
 
         End If
 
@@ -222,26 +224,28 @@ Partial Public Class frmMain
                 gMusic.Track_title = Mid(gMusic.Track_title, Len(gMusic.Track_artist) + 1)
                 gMusic.Track_title = Trim(gMusic.Track_title)
 
-                If gMusic.Track_album <> "" Then
+            End If
 
-                    If InStr(gMusic.Track_title, "(" & gMusic.Track_album & ")") > 0 Then
+        End If
 
-                        ' This skips the album plus its two brackets. For album "Help!" (length 5)
-                        ' the title is read from position 8, dropping "(Help!)".
-                        gMusic.Track_title = Mid(gMusic.Track_title, Len(gMusic.Track_album) + 3)
+        ' A title that starts with the album in brackets, as in the new name "Artist, (Album) Title",
+        ' loses it whether or not the title held the artist.
+        If gMusic.Track_album <> "" Then
 
-                    End If
-                    If Strings.Left(gMusic.Track_title, 1) = "," Then
+            If InStr(gMusic.Track_title, "(" & gMusic.Track_album & ")") = 1 Then
 
-                        gMusic.Track_title = Mid(gMusic.Track_title, 2)
-
-                    End If
-
-                    gMusic.Track_title = Trim(gMusic.Track_title)
-
-                End If
+                ' This skips the album plus its two brackets. For album "Help!" (length 5)
+                ' the title is read from position 8, dropping "(Help!)".
+                gMusic.Track_title = Mid(gMusic.Track_title, Len(gMusic.Track_album) + 3)
 
             End If
+            If Strings.Left(gMusic.Track_title, 1) = "," Then
+
+                gMusic.Track_title = Mid(gMusic.Track_title, 2)
+
+            End If
+
+            gMusic.Track_title = Trim(gMusic.Track_title)
 
         End If
 
@@ -311,6 +315,9 @@ Partial Public Class frmMain
             File.File_path = File.File_path & "\" & "Soundtrack"
 
         End If
+
+        ' The save step (btnMusic_save_one_Click_part_2) reads the destination folder from here.
+        gMusic.File_new_full_name = File.File_path
 
         Locals.Action = "Condition file extension"
 
@@ -387,10 +394,12 @@ Partial Public Class frmMain
 
                 Else
 
+                    ' Extended must exist before it is read; left empty, the tags are always written.
+                    File.Extended = New udtFile_extended_properties
                     If gMusic.Track_artist <> File.Extended.Contributing_artists_13 Then
 
-                        ' The v1 tag is tried first, and v2 only if v1 reports failure. Only a v1
-                        ' success sets Locals.Success, which gates the copy below.
+                        ' The v1 tag is tried first, and v2 only if v1 reports failure. The tag
+                        ' written sets Locals.Success, which gates the copy below.
                         Mp3_tag_v1_set()
 
                         If uOp.Success = True Then
@@ -400,6 +409,7 @@ Partial Public Class frmMain
                         Else
 
                             Mp3_tag_v2_set()
+                            Locals.Success = uOp.Success
 
                         End If
 
@@ -412,6 +422,8 @@ Partial Public Class frmMain
 
                         Locals.Action = "Save it"
 
+                        ' The destination folder that Gmusic_conditioning built.
+                        File.File_path = gMusic.File_new_full_name
                         If Dir(File.File_path, vbDirectory) = "" Then
 
 

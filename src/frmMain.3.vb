@@ -12,7 +12,9 @@ Partial Public Class frmMain
         Dim tMsg As String = ""
 #End Region
 
-        If Not uApp.Initialising And uApp.Startup_sequence >= StartupSequenceType.StartupSequenceComplete Then GoTo Get_out
+        ' Called again after the start has completed (after a top dialogue): nothing is left to do,
+        ' and the status the dialogue's follow-up set is kept.
+        If Not uApp.Initialising And uApp.Startup_sequence >= StartupSequenceType.StartupSequenceComplete Then Exit Sub
         uOp.Event_ = "Form load"
         tLocals.Subr = "Form load, part 2"
 
@@ -587,10 +589,11 @@ Get_out_2:
 
     Private Sub AdministratorLoginToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AdministratorLoginToolStripMenuItem.Click
         If Not tabControl_main.TabPages.Contains(tabPassword) Then
-            ' Unlike Settings and About, this neither flags preferences as changed nor records
-            ' Tab_last.
+            ' Unlike Settings and About, this does not flag preferences as changed.
             tabControl_main.TabPages.Insert(tabControl_main.TabCount, tabPassword)
         End If
+        ' Records the tab shown before the switch, where Okay and Cancel return.
+        uUser.Tab_last = tabControl_main.SelectedTab.Name
 
         tabControl_main.SelectedIndex = tabControl_main.TabPages.IndexOf(tabPassword)
     End Sub

@@ -411,7 +411,8 @@ Partial Public Class frmMain
         txtPw_password.Enabled = True
         txtPw_password.Text = ""
         btnPw_okay.BackColor = uApp.Colours.Okay
-        ' Okay stays disabled until a logout username or a non-empty password loses focus.
+        ' Okay stays disabled until a logout username, or a non-empty password with a user name,
+        ' loses focus.
         btnPw_okay.Enabled = False
         btnPw_cancel.BackColor = uApp.Colours.Cancel
         txtPw_username.Focus()
@@ -447,7 +448,8 @@ Partial Public Class frmMain
     Private Sub txtPw_password_LostFocus(ByVal sender As Object, _
     ByVal e As System.EventArgs) Handles txtPw_password.LostFocus
 
-        If txtPw_password.Text <> "" Then
+        ' Okay needs a user name too, as the user name box's own handler does.
+        If txtPw_password.Text <> "" And txtPw_username.Text <> "" Then
             btnPw_okay.Enabled = True
             btnPw_okay.Focus()
         End If
@@ -523,9 +525,6 @@ Partial Public Class frmMain
             uOp.Administer = False
         End If
 
-        If uLoc.Msg <> "" Then
-            Statuslabel1_set(uLoc.Msg, False)
-        End If
         ' Both boxes are cleared whatever the outcome.
         txtPw_username.Text = ""
         txtPw_password.Text = ""
@@ -533,6 +532,11 @@ Partial Public Class frmMain
         uLoc.Action = "Return to previous tab"
         ' Focus returns to the tab recorded in Tab_last, if one is recorded.
         If uUser.Tab_last <> "" Then tabControl_main.SelectTab(uUser.Tab_last)
+
+        ' Shown after the return, as the tab change resets the status.
+        If uLoc.Msg <> "" Then
+            Statuslabel1_set(uLoc.Msg, False)
+        End If
         uOp.Success = False
         uOp.Event_ = ""
 
