@@ -476,7 +476,9 @@ Get_out_2:
 
     End Sub
 
-    Private Sub frmMain_KeyUp(ByVal sender As Object, ByVal k As KeyEventArgs) Handles Me.KeyUp
+    Private Sub frmMain_KeyUp(ByVal sender As Object, ByVal k As KeyEventArgs) Handles Me.KeyDown
+        ' On key down, so that Key_handle's k.Handled stops the tab control from also moving on
+        ' Ctrl+PgUp/PgDn (under Mono, KeyPreview lets the form handle the key first).
         Key_handle(k)
 
     End Sub

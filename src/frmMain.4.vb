@@ -193,13 +193,15 @@ Partial Public Class frmMain
 
             If k.Control And Not k.Shift And Not k.Alt Then
 
-                Select Case k.KeyValue
+                ' KeyCode, not KeyValue: under Mono KeyValue also carries the modifier bits (Ctrl+3 gives
+                ' 131123, not 51), so no case would match.
+                Select Case k.KeyCode
 
                     Case Asc("1") To Asc("9")
                         ' Ctrl+1 to Ctrl+8 pick the tab at that position, counted from one, so
                         ' Ctrl+3 gives 51 - 48 = 3 and selects index 2. Ctrl+9 always selects the
                         ' last tab, however many tabs there are.
-                        TabItem_number = CShort(k.KeyValue) - Asc("0")
+                        TabItem_number = CShort(k.KeyCode) - Asc("0")
                         If TabItem_number <= 0 Then
                             tabControl_main.SelectTab(0)
                         ElseIf TabItem_number = 9 Then
@@ -207,13 +209,13 @@ Partial Public Class frmMain
                         ElseIf TabItem_number <= tabControl_main.TabCount Then
                             tabControl_main.SelectTab(CInt(TabItem_number) - 1)
                         Else
-                            tabControl_main.SelectTab(tabControl_main.TabCount)
+                            tabControl_main.SelectTab(tabControl_main.TabCount - 1)
                         End If
                         k.Handled = True
 
                     Case Keys.NumPad1 To Keys.NumPad9
                         'Select a tab by its number on the numeric keypad
-                        TabItem_number_dec = CShort(k.KeyValue) - Keys.NumPad0
+                        TabItem_number_dec = CShort(k.KeyCode) - Keys.NumPad0
                         If TabItem_number_dec <= 0 Then
                             tabControl_main.SelectTab(0)
                         ElseIf TabItem_number_dec = 9 Then
@@ -221,7 +223,7 @@ Partial Public Class frmMain
                         ElseIf TabItem_number_dec <= tabControl_main.TabCount Then
                             tabControl_main.SelectTab(CInt(TabItem_number_dec) - 1)
                         Else
-                            tabControl_main.SelectTab(tabControl_main.TabCount)
+                            tabControl_main.SelectTab(tabControl_main.TabCount - 1)
                         End If
                         k.Handled = True
 
@@ -251,7 +253,7 @@ Partial Public Class frmMain
             Else
                 'NOTHING OR ALL KEYS PRESSED
 
-                Select Case k.KeyValue
+                Select Case k.KeyCode
 
                     Case Keys.Escape
                         Select Case tabControl_main.SelectedTab.Name
@@ -278,7 +280,12 @@ Partial Public Class frmMain
 
         'All done
         uOp.Subr = ""
-        If uOp.Event_ = uL.Subr Then uOp.Event_ = ""
+        If uOp.Event_ = uL.Subr Then
+            ' A handled key may have changed the tab, which leaves "working..." in status label 1 for
+            ' the owner of the event to reset, as other event handlers do.
+            If k.Handled Then Statuslabel1_set("", False)
+            uOp.Event_ = ""
+        End If
 
     End Sub
 
@@ -620,7 +627,13 @@ Partial Public Class frmMain
         'Subroutine for clicked hyperlinks (not command buttons) in App.
 
         If tAddress.StartsWith("http") Or tAddress.StartsWith("www") Or LCase(tAddress).StartsWith("mailto") Then
-            System.Diagnostics.Process.Start(tAddress)
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                ' Mono's shell execute finds xdg-open on PATH but never starts it (Win32Exception "Cannot
+                ' find the specified file"), so the address is handed to xdg-open here, quoted as one argument.
+                System.Diagnostics.Process.Start("xdg-open", """" & tAddress & """")
+            Else
+                System.Diagnostics.Process.Start(tAddress)
+            End If
         Else
             ' Any other text is not opened; it is only reported in a message box.
             MessageBox.Show("Item clicked: " & tAddress & ".")

@@ -517,8 +517,8 @@ Error_handler:
         uLocals.Action = "Main start" 'Set here in case overwritten by subroutines.
 
         uLocals.Action = "Set form elements"
-        ' The short name is appended to the current caption, so each call adds it again.
-        tabAbout.Text = tabAbout.Text & " " & uApp.Short_name
+        ' Built from "About" each time, so a second visit does not add the short name again.
+        tabAbout.Text = "About " & uApp.Short_name
 
         tCopy = uApp.App_name
 
@@ -553,16 +553,20 @@ Error_handler:
         'Set the "About" tab: Company website.
         lblAbout_link.Text = "Web: " & uLIS.LLC & "."
         ' Start 5 skips the five characters of "Web: ", so only the text after them is the link.
+        ' The links of an earlier visit are cleared first: LinkLabel rejects overlapping links.
+        lblAbout_link.Links.Clear()
         lblAbout_link.Links.Add(5, 100, "www.kestrelworks.example")
 
         'Set the "About" tab: Support e-mail link.
         lblAbout_email_support_link.Text = "Email support: " & uLIS.Support_email & "."
         ' Start 15 skips the fifteen characters of "Email support: ". The mailto target carries a
         ' subject query.
+        lblAbout_email_support_link.Links.Clear()
         lblAbout_email_support_link.Links.Add(15, 100, "Mailto:" & uLIS.Support_email & "?subject=Support request.")
 
         'Set the "About" tab: Support web page link.
         lblAbout_support_web_page_link.Text = "Web-mail support."
+        lblAbout_support_web_page_link.Links.Clear()
         lblAbout_support_web_page_link.Links.Add(0, 200, "https://forms.office.com/Pages/ResponsePage.aspx?id=YOUR_FORM_ID")
 
         'Set the "About" tab: Description.
