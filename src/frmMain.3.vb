@@ -448,7 +448,10 @@ Get_out_2:
         ' not call Form_resize.
         uApp.App_name = "" ' External shutdown
         Try
-            End
+            ' When End_game's Application.Exit raises this event again, under Mono it holds its lock
+            ' on the open forms: End here would run the finalizers of the undisposed forms, which wait
+            ' 40 s for that lock or fail the exit with code 255. End_game ends once they are disposed.
+            If e.CloseReason <> CloseReason.ApplicationExitCall Then End
         Catch ex As Exception
             Debugger.Break()
             tLocals.Error_description = ex.Message
