@@ -118,9 +118,7 @@ Select_row:
 
             ' A new memory, or one whose row was removed. The first row holds only App_name and
             ' App_revision, so First_run_completed_date stays #1/1/1904# and the caller runs
-            ' First_run. Whether the insert worked is judged by selecting the row again, not by
-            ' uOp.Success: Preference_insert_first's last line, a single-line If continued onto
-            ' an "Else :" line, always leaves it False.
+            ' First_run. The row is selected again to read it; finding none a second time fails.
             uLoc.Action = "Call Preference insert first"
             Preference_insert_first(uDb)
             uOp.Subr = uLoc.Subr
