@@ -8,8 +8,8 @@ Module Crypt_rc4
     ''' hexadecimal text, two upper-case digits a byte, so 3 bytes give 6 digits. With tEncrypt
     ''' False (the default), tText must be such hexadecimal text, in either case and with any spaces
     ''' ignored, and the result is the plain text. Text and key go to bytes as UTF-8.
-    ''' Nothing is thrown. Text to decrypt that is not hexadecimal (or has an odd number of digits)
-    ''' is given back as it is; an empty key gives "" with a log line and uOp.Success False; an
+    ''' Nothing is thrown. Text to decrypt that is not hexadecimal (or has an odd number of digits),
+    ''' and an empty key, give "" with a log line and uOp.Success False; an
     ''' empty tText gives "" with uOp.Success True. Nothing is logged on success, as callers use this inside expressions.
     ''' uCrypt is the working state: Plaintext and Cyphertext hold the last pair, Temp the
     ''' hexadecimal text, and i and j are the keystream indexes of RC4_processor_fn.
@@ -56,9 +56,8 @@ Module Crypt_rc4
             ' Like's [!...] list matches any one character outside it, so the test is True as soon
             ' as one character is not a hexadecimal digit.
             If Len(uCrypt.Temp) Mod 2 <> 0 Or uCrypt.Temp Like "*[!0-9A-Fa-f]*" Then
-                ' Not a cyphertext: the value is kept in plain text, as clsEncrypt.Encrypt_it_fn does.
-                Crypt_rc4_fn = tText
-                uLoc.Success = udtBoolean_extended.True_
+                uLoc.Msg = "Not a cyphertext."
+                uLoc.Error_count += 1 : uLoc.Status = "Failed" : uLoc.Success = udtBoolean_extended.False_
                 GoTo Exit_function
             End If
 

@@ -101,9 +101,9 @@ Module Email_Smtp
       Locals.Action = "Test email structure"
 
       ' Continue_ becomes True only when a sender address is set; each later check can only clear
-      ' it, so all five fields must be non-empty.
+      ' it, so all four fields must be non-empty. The password may be empty: a server that takes
+      ' mail without a login needs none.
       If uApp.Email_udt.From_address <> "" Then Locals.Continue_ = True
-      If uApp.Email_udt.From_password = "" Then Locals.Continue_ = False
       If uApp.Email_udt.Smtp_server = "" Then Locals.Continue_ = False
       If uApp.Email_udt.Recipient_address = "" Then Locals.Continue_ = False
       If uApp.Email_udt.Subject = "" Then Locals.Continue_ = False

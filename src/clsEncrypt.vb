@@ -39,9 +39,8 @@ Public Class clsEncrypt
     ''' submission code, which people copy and email, is made with 4 and reads "1A2B-3C4D-...";
     ''' 0 (the stored values decrypted at the admin login and for FTP) is one unbroken string.
     ''' Decrypting ignores tN and takes either form, dashes and spaces being dropped.
-    ''' A value to decrypt that is not a cyphertext (not hexadecimal once the dashes are dropped,
-    ''' e.g. the placeholders "&lt;ENCRYPTED_ADMIN_USERNAME&gt;" of the published source) is taken
-    ''' as plain text: it comes back unchanged, with a log line. An empty tText gives "".
+    ''' A value to decrypt that is not a cyphertext (not hexadecimal once the dashes are dropped)
+    ''' is a failure: it gives "", with a log line. An empty tText gives "".
     ''' The outcome is in uOp.Success.
     ''' </summary>
     Public Shared Function Encrypt_it_fn(ByVal tText As String, ByVal tEncrypt As Boolean, ByVal tN As Integer) As String
@@ -90,12 +89,11 @@ Public Class clsEncrypt
             uLoc.Msg = Replace(Replace(Trim(tText), "-", ""), " ", "")
             If uLoc.Msg = "" Or Len(uLoc.Msg) Mod 2 <> 0 Or uLoc.Msg Like "*[!0-9A-Fa-f]*" Then
                 ' Logged without the value, as it may be a password.
-                uLoc.Action = "Not a cyphertext, taken as plain text"
-                uLoc.Status = "Completion" : uLoc.Success = udtBoolean_extended.True_
+                uLoc.Action = "Not a cyphertext"
+                uLoc.Error_count += 1 : uLoc.Status = "Failed" : uLoc.Success = udtBoolean_extended.False_
                 Kernel_common.Log_write(uLoc, 0)
                 uOp.Subr = tOp_subr : uOp.Called_from = tOp_called_from
-                Encrypt_it_fn = tText
-                uOp.Success = True
+                uOp.Success = False
                 Exit Function
             End If
 

@@ -411,8 +411,7 @@ Partial Public Class frmMain
         txtPw_password.Enabled = True
         txtPw_password.Text = ""
         btnPw_okay.BackColor = uApp.Colours.Okay
-        ' Okay stays disabled until a logout username, or a non-empty password with a user name,
-        ' loses focus.
+        ' Okay stays disabled until a logout username or a non-empty password loses focus.
         btnPw_okay.Enabled = False
         btnPw_cancel.BackColor = uApp.Colours.Cancel
         txtPw_username.Focus()
@@ -448,8 +447,7 @@ Partial Public Class frmMain
     Private Sub txtPw_password_LostFocus(ByVal sender As Object, _
     ByVal e As System.EventArgs) Handles txtPw_password.LostFocus
 
-        ' Okay needs a user name too, as the user name box's own handler does.
-        If txtPw_password.Text <> "" And txtPw_username.Text <> "" Then
+        If txtPw_password.Text <> "" Then
             btnPw_okay.Enabled = True
             btnPw_okay.Focus()
         End If
@@ -477,8 +475,9 @@ Partial Public Class frmMain
         uOp.Success = False
 
         ' Typed text is compared with the Encrypt_it_fn output for both values. Both must match
-        ' for administrator mode; any other input takes the hide path.
-        If txtPw_username.Text = encrypted_username And txtPw_password.Text = _
+        ' for administrator mode; any other input takes the hide path. A value that does not
+        ' decrypt is "", which no login matches.
+        If encrypted_username <> "" And txtPw_username.Text = encrypted_username And txtPw_password.Text = _
         encrypted_password Then
             uLoc.Action = "Enable administrator priveledges"
             uOp.Administer = True

@@ -21,26 +21,35 @@ Public Class AdminTests
                                   End Function, {user_name, password}))
     End Function
 
-    ' Issue 12: a wrong pair fails with the message; the pair the code's own decryption of its
-    ' stored values gives logs in (the registration menu item shown); "logout" logs out; an empty
-    ' user name leaves Okay disabled; each returns to the last tab.
+    ' Issues 12 and 20: the placeholders of the code's hidden values, or any other pair, are refused
+    ' with the message, and so is an empty pair (the hidden values do not decrypt here); "logout"
+    ' logs out; an empty password leaves Okay disabled; each returns to the last tab.
     <Fact>
-    Public Sub Administrator_login_and_logout()
+    Public Sub Administrator_login_is_refused_and_logout_works()
         Using machine As New Machine()
             Dim program = Start_new_user(machine)
             Dim status = Function() CStr(program.Eval(Function() Main().ToolStripStatusLabel1.Text & " " & Main().tabControl_main.SelectedTab.Name & " " & uOp.Administer))
 
-            Assert.True(Log_in(program, "admin", "wrong"))
+            For Each pair In {({"admin", "wrong"}), ({"<ENCRYPTED_ADMIN_USERNAME>", "<ENCRYPTED_ADMIN_PASSWORD>"}), ({"logout", ""})}
+                Assert.True(Log_in(program, pair(0), pair(1)))
+                If pair(0) = "logout" Then
+                    Assert.Equal("Template: Administrator successfully logged out. tabHome False", status())
+                Else
+                    Assert.Equal("Template: Administration login attempt failed. tabHome False", status())
+                End If
+            Next
+
+            ' "logout" enables Okay; the user name then emptied leaves an empty pair.
+            program.Run(Sub()
+                            Main().AdministratorLoginToolStripMenuItem.PerformClick()
+                            Main().txtPw_username.Text = "logout"
+                            Main().txtPw_password.Focus()
+                            Main().txtPw_username.Text = ""
+                            Main().btnPw_okay.PerformClick()
+                        End Sub)
             Assert.Equal("Template: Administration login attempt failed. tabHome False", status())
 
-            Assert.True(Log_in(program, "<ENCRYPTED_ADMIN_USERNAME>", "<ENCRYPTED_ADMIN_PASSWORD>"))
-            Assert.Equal("Template: Administrator successfully logged in. tabHome True", status())
-            Assert.True(CBool(program.Eval(Function() Main().EnterRegistrationCodeToolStripMenuItem.Available AndAlso Not uReg.Registered)))
-
-            Assert.True(Log_in(program, "logout", ""))
-            Assert.Equal("Template: Administrator successfully logged out. tabHome False", status())
-
-            Assert.False(Log_in(program, "", "<ENCRYPTED_ADMIN_PASSWORD>"))
+            Assert.False(Log_in(program, "admin", ""))
             program.Run(Sub() Main().btnPw_cancel.PerformClick())
             Assert.Equal("tabHome False", CStr(program.Eval(Function() Main().tabControl_main.SelectedTab.Name & " " & uOp.Administer)))
         End Using
