@@ -225,7 +225,9 @@ Error_handler:
                     Case "Dataset fill"
                         ' "Retry" from Database_error_handler runs the fill again, up to three
                         ' times. A missing table or column is made by the level 05 diagnostic,
-                        ' once, and the fill is then run again. uDb.Attempt counts the tries.
+                        ' once, and the row is then selected again: the repair's own queries
+                        ' leave the adapter made for the fill at Nothing. uDb.Attempt counts the
+                        ' tries.
                         Database_error_handler(uLoc, uDb)
                         uOp.Subr = uLoc.Subr
                         If uLoc.Action = "Retry" And uDb.Attempt < 3 Then uDb.Attempt += 1 : uLoc.Action = "Dataset fill" : uLoc.Error_count -= 1 : Resume
@@ -233,7 +235,7 @@ Error_handler:
                             uDb.Attempt += 1
                             Database_diagnostic_level_05(uDb)
                             uOp.Subr = uLoc.Subr
-                            If uOp.Success Then uLoc.Action = "Dataset fill" : uLoc.Error_count -= 1 : uOp.Success = False : Resume
+                            If uOp.Success Then uLoc.Action = "Dataset fill" : uLoc.Error_count -= 1 : uOp.Success = False : Resume Select_row
                         End If
                         uError.Extra = uDb.Cmd_str : Stop : Error_display(uLoc)
                     Case Else

@@ -603,7 +603,8 @@ Partial Public Class frmMain
 
         If dgvMusic_naming.Rows.Count > 0 Then
 
-            For Each tRow In dgvMusic_naming.Rows
+            ' Over a copy of the rows, as the loop removes them from the grid.
+            For Each tRow In New ArrayList(dgvMusic_naming.Rows)
 
                 dgvMusic_naming.Rows.RemoveAt(0)
 

@@ -265,7 +265,7 @@ Partial Class frmMain
 
         End If
 
-        ' frmMain_Load_part_02 covers the stages up to 37. The counter jumps to 37 only when it
+        ' frmMain_Load_part_02 covers the stages up to 38. The counter is left at 38 only when it
         ' succeeds.
         If uApp.Startup_sequence < 37 Then
 
@@ -292,7 +292,7 @@ Partial Class frmMain
                 ' example, 800 - 75 - 30 = 695.
                 txtCon_help.Width = Width - btnContext_more.Width - 30
 
-                uApp.Startup_sequence = 37
+                uApp.Startup_sequence = StartupSequenceType.StartupSequenceComplete
 
             End If
 

@@ -51,6 +51,8 @@ Partial Public Class frmMain
         uLoc.Action = "Hide top dialogue"
         ' Collapsing Panel1 hides the prompt area; the tabs stay disabled until this point.
         top_split_container.Panel1Collapsed = True
+        ' The help panel shows, as in First_run_wizard_set.
+        top_split_container.Panel2Collapsed = False
         tabControl_main.Enabled = True
         uDialogue.Active = False
 
@@ -198,6 +200,7 @@ Exit_sub:
         uDialogue.Response_str = Nothing
 
         top_split_container.Panel1Collapsed = True
+        top_split_container.Panel2Collapsed = False
         tabControl_main.Enabled = True
         Context_sensitive_help_set()
 

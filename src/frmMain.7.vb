@@ -172,6 +172,9 @@ Partial Public Class frmMain
             End If
         Else
             top_split_container.Panel1Collapsed = True
+            ' The help panel shows, as Windows Forms shows the other panel; Mono's SplitContainer
+            ' only hides the one collapsed, which step 1 may have left beside a collapsed Panel2.
+            top_split_container.Panel2Collapsed = False
         End If
 completion:
         ' Failures count toward uError.Count. At 20 local or total errors, Infinite_loop is

@@ -73,13 +73,14 @@ Partial Public Class frmMain
 
                 'Return positive operation status.
                 uOp.Success = True
-            ' Unlike the other tabs, uOp.Success is not set here, so the Main_completion check
-            ' uses whatever the Music routines leave in it. tClear True empties both grids; False
-            ' loads the files.
+            ' tClear True empties both grids; False loads the files.
             Case tabMusic.Name
                 If tClear = True Then
                     dgvMusic_naming_clear()
                     dgvMusic_details_clear_contents()
+
+                    'Return positive operation status.
+                    uOp.Success = True
                 Else
                     tabMusic_load_files()
                 End If

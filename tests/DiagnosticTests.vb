@@ -111,6 +111,14 @@ Public Class DiagnosticTests
             Assert.EndsWith("Diagnostic check memory structure check completion." & vbCrLf, result)
             Assert.Equal(email, Assert.Single(Memory(machine, "SELECT Reg_email FROM Preference")))
             Assert.Contains("Checking table Preference... Table Preference exists. Check all fields... All fields exist.", Click(program, "btnDiagnostic_check_memory_structure"))
+
+            ' Issue 21: with the table lost while the program is closed, the start makes it again
+            ' (the level 05 diagnostic), reads the row that the repair wrote and goes on, asking
+            ' for the email that was lost with the table.
+            machine.Stop()
+            Sql(machine, "DROP TABLE Preference")
+            Start_new_user(machine)
+            Assert.Single(Memory(machine, "SELECT Id FROM Preference"))
         End Using
     End Sub
 End Class

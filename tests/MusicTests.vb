@@ -46,6 +46,13 @@ Public Class MusicTests
                     Threading.Thread.Sleep(100)
                 Next
                 Assert.Equal("https://www.google.co.nz/search?q=" & u & "a+-+first+song+(first+album)", File.ReadAllText(log).Trim())
+
+                ' Issue 21: View > Refresh lists the files again, with their suggested names.
+                program.Run(Sub() Global.Template.My.MyProject.Forms.frmMain.RefreshToolStripMenuItem.PerformClick())
+                Assert.Equal({u & "a - first song (first album).mp3 | " & v & "a, First Song (First Album)",
+                              u & "b - second song.mp3 | " & v & "b, Second Song",
+                              u & "sub\" & u & "c - third song.mp3 | " & v & "c, Third Song"}, Rows(program, u))
+                Assert.Equal("Template: ready.", CStr(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.ToolStripStatusLabel1.Text)))
             End Using
         Finally
             Clean(u)

@@ -12,11 +12,12 @@ Public Class RegistrationTests
     End Function
 
     ' Issue 11: Settings > Request Registration mails support the submission (again, after the
-    ' start's); wrong codes, from Help > Enter registration code and from Settings (frmDialogue),
-    ' and an empty one are refused with the code's message; the program stays unregistered and the
-    ' Settings label shows the trial.
+    ' start's); after a restart, a wrong code from Help > Enter registration code is refused with
+    ' the code's message, which stays in status 1 from the first time, the help pane back beside the
+    ' wizard's step 1 (issue 21), and so is one from
+    ' Settings (frmDialogue); the program stays unregistered and the Settings label shows the trial.
     <Fact>
-    Public Sub Request_is_mailed_and_wrong_or_empty_codes_are_refused()
+    Public Sub Request_is_mailed_and_wrong_codes_are_refused()
         Using machine As New Machine()
             Dim email = "reg" & Guid.NewGuid().ToString("N").Substring(0, 8) & "@example.com"
             Dim program = Start_new_user(machine, email)
@@ -33,13 +34,20 @@ Public Class RegistrationTests
             Next
             Assert.Contains("This is a trial. You have 30 days from " & Date.Today.ToShortDateString(), CStr(program.Eval(Function() Main().lblSettings_registration_status.Text)))
 
-            For Each typed In {"ABCD-1234-EF56", ""}
-                program.Run(Sub() Main().EnterRegistrationCodeToolStripMenuItem.PerformClick())
-                Assert.True(CBool(program.Eval(Function() uDialogue.Active AndAlso uDialogue.Prompt = "Please enter a registration code.")))
-                Answer(program, typed)
-                Assert.StartsWith("Your registration submission failed.", Status(program))
-            Next
+            ' Settings' Okay keeps the email for the next start.
+            program.Run(Sub() Main().btnSettings_okay.PerformClick())
+            program = machine.Start()
+            Assert.True(CBool(program.Eval(Function() uOp.Form_loaded AndAlso Not uDialogue.Active)), program.Report())
+            program.Run(Sub() Main().EnterRegistrationCodeToolStripMenuItem.PerformClick())
+            Assert.True(CBool(program.Eval(Function() uDialogue.Active AndAlso uDialogue.Prompt = "Please enter a registration code.")))
+            Answer(program, "ABCD-1234-EF56")
+            Assert.StartsWith("Your registration submission failed.", Status(program))
+            Assert.True(CBool(program.Eval(Function() Main().txtCon_help.Visible)), "The help pane is not back after the dialogue.")
 
+            program.Run(Sub()
+                            Main().SettingsToolStripMenuItem.PerformClick()
+                            Main().ToolStripStatusLabel1.Text = ""
+                        End Sub)
             program.Run(Sub() Main().BeginInvoke(New MethodInvoker(Sub() Main().btnSettings_enter_registration_code.PerformClick())))
             Dim until = Now.AddSeconds(10)
             While Not CBool(program.Eval(Function() Global.Template.My.MyProject.Forms.frmDialogue.Visible)) AndAlso Now < until

@@ -35,7 +35,8 @@ Public Class WizardTests
     End Sub
 
     ' Once completed, the wizard opened again (here from the View menu on the Memory Query tab,
-    ' where Form_minimum_size has no case) is only hidden by Cancel, and the program goes on;
+    ' where Form_minimum_size has no case) is only hidden by Cancel, the help pane back in its
+    ' place (issue 21), and the program goes on;
     ' Settings > "Run First Run wizard." opens it again at step 1, kept in the memory.
     <Fact>
     Public Sub After_completion_Cancel_only_hides_the_wizard_and_Settings_reopens_it()
@@ -50,6 +51,7 @@ Public Class WizardTests
             Assert.StartsWith("First run wizard step 1 of 5.", Wizard(program))
             program.Run(Sub() Global.Template.My.MyProject.Forms.frmMain.btnFirst_run_cancel.PerformClick())
             Assert.Equal("(hidden)", Wizard(program))
+            Assert.True(CBool(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.txtCon_help.Visible)), "The help pane is not back.")
             Assert.True(CBool(program.Eval(Function() uOp.Form_loaded AndAlso Not Global.Template.My.MyProject.Forms.frmMain.IsDisposed)))
             Assert.False(CBool(Memory(machine, "SELECT First_run_wizard FROM Preference")(0)))
 
