@@ -44,67 +44,47 @@ Partial Module Database_common
 #Region "Preferences load"
 
     ''' <summary>
-    ''' Reads this app's Preference row (WHERE App_name = uApp.Name_for_preferences) back into uApp,
-    ''' uActive, uUser and uReg: the columns Preferences_write writes, with the same field to column
-    ''' mapping, plus Reg_30_day_trial_from_date, which only Preferences_write_one writes and which
-    ''' the trial check needs. A null column, or an empty text, leaves the value in memory as it is.
-    ''' App_build and App_revision are not copied over this build's own; a stored pair later than
-    ''' this build's opens the Critical "This is not the latest version of" dialogue, whose OK ends
-    ''' the run (frmMain.6.vb), and Preferences_loaded stays False so this older build never writes
-    ''' over the later build's preferences.
-    ''' With no row, the first one is inserted through Preference_insert_first, which also sets
-    ''' uApp.First_run_in_progress, and is read back. With more than one, the first (lowest Id) is
-    ''' read and Preferences_duplicate_fix removes the last. Then Preferences_load_local and
-    ''' Preferences_load_environment_dump_completed_date run, and uApp.Preferences_loaded is set,
-    ''' which lets Preferences_write save from then on.
-    ''' tX True loads again even when the preferences are already loaded. False, the start-up call,
-    ''' loads them once; a later call only reports success, so nothing changed in memory since is
-    ''' lost. The outcome is in uOp.Success.
+    ''' Reads this app's Preference row (App_name = uApp.Name_for_preferences) into uApp, uActive,
+    ''' uUser and uReg, with the field to column mapping of Preferences_write, plus
+    ''' Reg_30_day_trial_from_date, which the trial check needs. A null column leaves the value in
+    ''' memory as it is. A stored App_build or App_revision later than this build's opens the
+    ''' Critical "This is not the latest version of" dialogue, whose OK ends the run (frmMain.6.vb).
+    ''' With no row, the first one is inserted through Preference_insert_first and read back. With
+    ''' more than one, the first is read and Preferences_duplicate_fix removes the last. Then
+    ''' Preferences_load_local and Preferences_load_environment_dump_completed_date run, and
+    ''' uApp.Preferences_loaded lets Preferences_write save from then on.
+    ''' tX False, the start-up call, loads them once. The outcome is in uOp.Success.
     ''' </summary>
     Public Sub Preferences_load(ByVal tX As Boolean)
 
         Dim uDb As New udtDatabase_oledb
         Dim uLoc As New udtLocals : uLoc.Subr = "Preferences load"
         Dim uSearch As New udtSearch
-        Dim tRow As DataRow = Nothing
-        Dim tStored_build As Decimal
-        Dim tStored_revision As Date = udtuStandard_texts.Date_null
+        Dim tRow As DataRow
         Dim tInserted As Boolean
-        ' True when tThe_row has the column and it is not null. It captures no variable, which On
-        ' Error would not allow.
-        Dim Has_value = Function(tThe_row As DataRow, tColumn As String) As Boolean
-                            Return tThe_row.Table.Columns.Contains(tColumn) AndAlso Not IsDBNull(tThe_row.Item(tColumn))
-                        End Function
 
         If uOp.Event_ = "" Then uOp.Event_ = uLoc.Subr
         uOp.Subr = uLoc.Subr : uLoc.Status = "Initiation" : Kernel_common.Log_write(uLoc, 0) : uOp.Subr = uLoc.Subr
-        frmMain.Statuslabel1_set("", False)
         uLoc.Status = ""
 
         If uApp.Preferences_loaded And Not tX Then uLoc.Action = "Already loaded" : GoTo Exit_sub
 
         On Error GoTo Error_handler
 
-        If uOp.Form_initialising Then uApp.Progressbar_steps_total += 1
-
         uLoc.Action = "Point to memory"
         If Not (tDb_point_to_uMemory_fn(uDb)) Then Stop : uLoc.Error_count += 1 : uLoc.Status = "Failed" : uLoc.Success = udtBoolean_extended.False_ : GoTo Exit_sub
         uOp.Subr = uLoc.Subr
         uOp.Success = False
 
-        If Not File.Exists(uDb.Database) Then Stop : uLoc.Action = "Memory not found" : uLoc.Error_count += 1 : uLoc.Status = "Failed" : uLoc.Success = udtBoolean_extended.False_ : GoTo Exit_sub
-
 Select_row:
         uLoc.Action = "Sql build select"
         uDb.Table_name = "Preference"
-        ' Every column is selected, so a column that an older memory lacks is skipped below rather
-        ' than failing the load; Preferences_write's upgrade path adds it.
-        uDb.Cmd_str = "SELECT * FROM " & uDb.Table_name & vbCrLf
-        uDb.Cmd_str &= "WHERE App_name='" & Replace(uApp.Name_for_preferences, "'", "''") & "'" & vbCrLf
-        uDb.Cmd_str &= "ORDER BY Id" & vbCrLf
+        uDb.Cmd_str = "SELECT * FROM " & uDb.Table_name & " WHERE App_name=? ORDER BY Id"
         Kernel_common.Sql_write(uDb.Cmd_str)
 
+        ' OLE DB binds the ? placeholder by position.
         uDb.Data_adapter = New OleDb.OleDbDataAdapter(uDb.Cmd_str, uDb.Conn_str)
+        uDb.Data_adapter.SelectCommand.Parameters.AddWithValue("@App_name", If(uApp.Name_for_preferences, ""))
         uDb.Dataset = New DataSet
 
         uLoc.Action = "Dataset fill" : uDb.Data_adapter.Fill(uDb.Dataset, uDb.Table_name)
@@ -116,92 +96,74 @@ Select_row:
 
             If tInserted Then Stop : uLoc.Action = "The first row was not inserted" : uLoc.Error_count += 1 : uLoc.Status = "Failed" : uLoc.Success = udtBoolean_extended.False_ : GoTo Exit_sub
 
-            ' A new memory, or one whose row was removed. The first row holds only App_name and
-            ' App_revision, so First_run_completed_date stays #1/1/1904# and the caller runs
-            ' First_run. The row is selected again to read it; finding none a second time fails.
+            ' A new memory. The first row holds only App_name and App_revision, so
+            ' First_run_completed_date stays #1/1/1904# and the caller runs First_run.
             uLoc.Action = "Call Preference insert first"
             Preference_insert_first(uDb)
             uOp.Subr = uLoc.Subr
             If uOp.Event_ = "" Or uApp.Terminating > 0 Then Stop : uLoc.Error_count += 1 : uLoc.Status = "Failed" : uLoc.Success = udtBoolean_extended.False_ : GoTo Exit_sub
             uOp.Success = False
-            uUser.Preferences_changed = True
             tInserted = True
             GoTo Select_row
 
-        Else
+        End If
 
-            tRow = uDb.Dataset.Tables(uDb.Table_name).Rows(0)
+        tRow = uDb.Dataset.Tables(uDb.Table_name).Rows(0)
 
-            uLoc.Action = "Check version"
-            uSearch.Keyword = "App_build" : If Has_value(tRow, uSearch.Keyword) Then If IsNumeric(tRow.Item(uSearch.Keyword)) Then tStored_build = CDec(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "App_revision" : If Has_value(tRow, uSearch.Keyword) Then If IsDate(tRow.Item(uSearch.Keyword)) Then tStored_revision = CDate(tRow.Item(uSearch.Keyword))
-            If tStored_build > uApp.App_build_number Or tStored_revision > uApp.App_revision_date Then
-                uLoc.Action = "Later version found"
-                uLoc.Msg = "This is not the latest version of " & uApp.App_name & ". A later version, build " & tStored_build & " of " & Date_format_fn(tStored_revision) & ", has already been used on this computer." & vbCrLf
-                uLoc.Msg &= "Please install the latest version. " & uApp.App_name & " will now close."
-                Msgbox_LIS_top(uLoc.Msg, udtAlert_types.Critical, udtDialogue_types.Okay_only, uLoc.Subr)
-                uOp.Subr = uLoc.Subr
-                If Not uOp.Success Then Stop : uLoc.Error_count += 1 : uLoc.Status = "Failed" : uLoc.Success = udtBoolean_extended.False_
-                uOp.Success = False
-                GoTo Exit_sub
-            End If
+        uLoc.Action = "Check version"
+        If (Not IsDBNull(tRow.Item("App_build")) AndAlso tRow.Item("App_build") > uApp.App_build_number) Or (Not IsDBNull(tRow.Item("App_revision")) AndAlso tRow.Item("App_revision") > uApp.App_revision_date) Then
+            uLoc.Msg = "This is not the latest version of " & uApp.App_name & ". Please install the latest version. " & uApp.App_name & " will now close."
+            Msgbox_LIS_top(uLoc.Msg, udtAlert_types.Critical, udtDialogue_types.Okay_only, uLoc.Subr)
+            uOp.Subr = uLoc.Subr
+            GoTo Exit_sub
+        End If
 
-            ' Dates go through IsDate, so a date stored as text in another culture's format is
-            ' skipped rather than raising.
-            uLoc.Action = "uApp"
-            uSearch.Keyword = "Environment_dump_emailed" : If Has_value(tRow, uSearch.Keyword) Then uApp.Environment_dump_emailed = CBool(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Environment_dump_completed_date" : If Has_value(tRow, uSearch.Keyword) Then If IsDate(tRow.Item(uSearch.Keyword)) Then uApp.Environment_dump_completed_date = CDate(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "First_run_completed_date" : If Has_value(tRow, uSearch.Keyword) Then If IsDate(tRow.Item(uSearch.Keyword)) Then uApp.First_run_completed_date = CDate(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Memory_check_completed_date" : If Has_value(tRow, uSearch.Keyword) Then If IsDate(tRow.Item(uSearch.Keyword)) Then uApp.Memory_check_completed_date = CDate(tRow.Item(uSearch.Keyword))
+        uLoc.Action = "Dataset read"
+        uSearch.Keyword = "Environment_dump_emailed" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uApp.Environment_dump_emailed = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Environment_dump_completed_date" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uApp.Environment_dump_completed_date = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "First_run_completed_date" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uApp.First_run_completed_date = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Memory_check_completed_date" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uApp.Memory_check_completed_date = tRow.Item(uSearch.Keyword)
 
-            uLoc.Action = "uActive"
-            uSearch.Keyword = "Country" : If Has_value(tRow, uSearch.Keyword) Then If CStr(tRow.Item(uSearch.Keyword)) <> "" Then uActive.Country = CStr(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Currency_" : If Has_value(tRow, uSearch.Keyword) Then If CStr(tRow.Item(uSearch.Keyword)) <> "" Then uActive.Currency_tla = CStr(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Currency_format" : If Has_value(tRow, uSearch.Keyword) Then If CStr(tRow.Item(uSearch.Keyword)) <> "" Then uActive.Currency_format = CStr(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Currency_symbol" : If Has_value(tRow, uSearch.Keyword) Then If CStr(tRow.Item(uSearch.Keyword)) <> "" Then uActive.Currency_symbol = CStr(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Corporation" : If Has_value(tRow, uSearch.Keyword) Then If CStr(tRow.Item(uSearch.Keyword)) <> "" Then uActive.Corporation_name = CStr(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Branch" : If Has_value(tRow, uSearch.Keyword) Then If CStr(tRow.Item(uSearch.Keyword)) <> "" Then uActive.Branch_name = CStr(tRow.Item(uSearch.Keyword))
+        uSearch.Keyword = "Country" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uActive.Country = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Currency_" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uActive.Currency_tla = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Currency_format" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uActive.Currency_format = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Currency_symbol" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uActive.Currency_symbol = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Corporation" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uActive.Corporation_name = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Branch" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uActive.Branch_name = tRow.Item(uSearch.Keyword)
 
-            uLoc.Action = "uUser"
-            uSearch.Keyword = "First_run_wizard" : If Has_value(tRow, uSearch.Keyword) Then uUser.First_run_wizard = CBool(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "First_run_wizard_step" : If Has_value(tRow, uSearch.Keyword) Then uUser.First_run_wizard_step = CShort(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "First_run_wizard_completed" : If Has_value(tRow, uSearch.Keyword) Then uUser.First_run_wizard_completed = CBool(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Main_top" : If Has_value(tRow, uSearch.Keyword) Then uUser.Main_top = CShort(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Main_left" : If Has_value(tRow, uSearch.Keyword) Then uUser.Main_left = CShort(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Main_height" : If Has_value(tRow, uSearch.Keyword) Then uUser.Main_height = CShort(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Main_width" : If Has_value(tRow, uSearch.Keyword) Then uUser.Main_width = CShort(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Min_sys_tray" : If Has_value(tRow, uSearch.Keyword) Then uUser.Min_sys_tray = CBool(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Speech" : If Has_value(tRow, uSearch.Keyword) Then uUser.Speech = CInt(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Start_maximised" : If Has_value(tRow, uSearch.Keyword) Then uUser.Start_maximised = CBool(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Start_home_tab" : If Has_value(tRow, uSearch.Keyword) Then uUser.Start_home_tab = CType(CInt(tRow.Item(uSearch.Keyword)), udtStandard_off_on)
-            uSearch.Keyword = "Tab_last" : If Has_value(tRow, uSearch.Keyword) Then If CStr(tRow.Item(uSearch.Keyword)) <> "" Then uUser.Tab_last = CStr(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Theme" : If Has_value(tRow, uSearch.Keyword) Then uUser.Theme = CType(CInt(tRow.Item(uSearch.Keyword)), udtTheme)
-            uSearch.Keyword = "User_first_name" : If Has_value(tRow, uSearch.Keyword) Then If CStr(tRow.Item(uSearch.Keyword)) <> "" Then uUser.First_name = CStr(tRow.Item(uSearch.Keyword))
+        uSearch.Keyword = "First_run_wizard" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uUser.First_run_wizard = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "First_run_wizard_step" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uUser.First_run_wizard_step = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "First_run_wizard_completed" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uUser.First_run_wizard_completed = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Main_top" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uUser.Main_top = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Main_left" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uUser.Main_left = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Main_height" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uUser.Main_height = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Main_width" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uUser.Main_width = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Min_sys_tray" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uUser.Min_sys_tray = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Start_maximised" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uUser.Start_maximised = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Start_home_tab" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uUser.Start_home_tab = CInt(tRow.Item(uSearch.Keyword))
+        uSearch.Keyword = "Tab_last" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uUser.Tab_last = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Theme" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uUser.Theme = CInt(tRow.Item(uSearch.Keyword))
+        uSearch.Keyword = "User_first_name" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uUser.First_name = tRow.Item(uSearch.Keyword)
 
-            uLoc.Action = "uReg"
-            uSearch.Keyword = "Reg_30_day_trial" : If Has_value(tRow, uSearch.Keyword) Then uReg.Trial_30_day = CBool(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Reg_30_day_trial_from_date" : If Has_value(tRow, uSearch.Keyword) Then If IsDate(tRow.Item(uSearch.Keyword)) Then uReg.Trial_30_day_from_date = CDate(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Reg_30_day_trial_20_days_notified" : If Has_value(tRow, uSearch.Keyword) Then uReg.Trial_30_day_20_days_notified = CBool(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Reg_code" : If Has_value(tRow, uSearch.Keyword) Then If CStr(tRow.Item(uSearch.Keyword)) <> "" Then uReg.Code = CStr(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Reg_code_sent" : If Has_value(tRow, uSearch.Keyword) Then uReg.Code_sent = CBool(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Reg_email" : If Has_value(tRow, uSearch.Keyword) Then If CStr(tRow.Item(uSearch.Keyword)) <> "" Then uReg.Email_address = CStr(tRow.Item(uSearch.Keyword))
-            uSearch.Keyword = "Registered" : If Has_value(tRow, uSearch.Keyword) Then uReg.Registered = CBool(tRow.Item(uSearch.Keyword))
+        uSearch.Keyword = "Reg_30_day_trial" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uReg.Trial_30_day = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Reg_30_day_trial_from_date" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uReg.Trial_30_day_from_date = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Reg_30_day_trial_20_days_notified" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uReg.Trial_30_day_20_days_notified = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Reg_code" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uReg.Code = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Reg_code_sent" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uReg.Code_sent = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Reg_email" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uReg.Email_address = tRow.Item(uSearch.Keyword)
+        uSearch.Keyword = "Registered" : If Not IsDBNull(tRow.Item(uSearch.Keyword)) Then uReg.Registered = tRow.Item(uSearch.Keyword)
 
-            If uDb.Rows_affected > 1 Then
-                uLoc.Action = "Call Preferences duplicate fix"
-                Preferences_duplicate_fix(uDb)
-                uOp.Subr = uLoc.Subr
-                ' A duplicate left behind does no harm, as every write updates all of them.
-                uOp.Success = False
-            End If
-
+        If uDb.Rows_affected > 1 Then
+            uLoc.Action = "Call Preferences duplicate fix"
+            Preferences_duplicate_fix(uDb)
+            uOp.Subr = uLoc.Subr
+            uOp.Success = False
         End If
 
         uLoc.Action = "Call Preferences load local"
         Preferences_load_local(uDb)
         uOp.Subr = uLoc.Subr
 
-        ' The latest date of any app's row, which replaces this row's date when later.
         uLoc.Action = "Call Preferences load environment dump completed date"
         Preferences_load_environment_dump_completed_date(uDb)
         uOp.Subr = uLoc.Subr
@@ -211,7 +173,6 @@ Select_row:
         uApp.Preferences_loaded = True
 
 Exit_sub:
-        If uOp.Event_ = "" Or uLoc.Error_count <> 0 Or uError.Number <> Nothing Or uApp.Terminating > 0 Then Stop : uLoc.Success = udtBoolean_extended.False_
         GoTo Exit_sub_
 
 Error_handler:
@@ -251,7 +212,6 @@ Exit_sub_:
         If uLoc.Error_count > 0 Or uLoc.Status = "Cancelled" Or uLoc.Status = "Failed" Or uOp.Event_ = "" Or uError.Number <> Nothing Or uApp.Terminating > 0 Then uLoc.Success = udtBoolean_extended.False_ Else uLoc.Success = udtBoolean_extended.True_
 
         Kernel_common.Log_write(uLoc, 0)
-        frmMain.Statuslabel1_set("", False)
         uOp.Subr = ""
         ' uOp.Success mirrors uLoc.Success so the caller can read the outcome.
         If uLoc.Success = udtBoolean_extended.True_ Then uOp.Success = True Else uOp.Success = False
@@ -353,7 +313,6 @@ Exit_sub_:
             uDb.Cmd_str &= "Main_height                      =" & CInt(uUser.Main_height) & ", " & vbCr
             uDb.Cmd_str &= "Main_width                       =" & CInt(uUser.Main_width) & ", " & vbCr
             uDb.Cmd_str &= "Min_sys_tray                     =" & uUser.Min_sys_tray & ", " & vbCr
-            uDb.Cmd_str &= "Speech                           =" & uUser.Speech & ", " & vbCr
             ' Start_maximised is False unless the form is maximised right now. The Main_* bounds
             ' are saved either way.
             If frmMain.WindowState = FormWindowState.Maximized Then

@@ -31,30 +31,20 @@ Partial Module Kernel_common
 
         Locals.Action = "Detect system values"
 
-        ' The values are those of the country passed in, found by its English, display or
-        ' two-letter name among the regions of the specific cultures; those of the system's current
-        ' region when it is empty or not found.
-        Dim Region As System.Globalization.RegionInfo = System.Globalization.RegionInfo.CurrentRegion
-        If tCountry <> "" Then
-            For Each tCulture As System.Globalization.CultureInfo In System.Globalization.CultureInfo.GetCultures(System.Globalization.CultureTypes.SpecificCultures)
-                Dim tRegion As New System.Globalization.RegionInfo(tCulture.Name)
-                If LCase(tRegion.EnglishName) = LCase(tCountry) Or LCase(tRegion.DisplayName) = LCase(tCountry) Or LCase(tRegion.Name) = LCase(tCountry) Then Region = tRegion : Exit For
-            Next
-        End If
-
-        Currency_english_name = Region.CurrencyEnglishName      ' E.g. "US Dollar"
-        Currency_native_name = Region.CurrencyNativeName        ' E.g. "US Dollar"
-        Currency_tla = Region.ISOCurrencySymbol                 ' E.g. "USD"
-        Currency_symbol = Region.CurrencySymbol                 ' E.g. "$"
-        Display_name = Region.DisplayName                       ' E.g. "United States"
-        English_name = Region.EnglishName                       ' E.g. "United States"
-        Name = Region.Name                                      ' E.g. "US"
-        Native_name = Region.NativeName                          ' E.g. "United States"
+        Currency_english_name = System.Globalization.RegionInfo.CurrentRegion.CurrencyEnglishName      ' E.g. "US Dollar"
+        Currency_native_name = System.Globalization.RegionInfo.CurrentRegion.CurrencyNativeName        ' E.g. "US Dollar"
+        Currency_tla = System.Globalization.RegionInfo.CurrentRegion.ISOCurrencySymbol                 ' E.g. "USD"
+        Currency_symbol = System.Globalization.RegionInfo.CurrentRegion.CurrencySymbol                 ' E.g. "$"
+        Display_name = System.Globalization.RegionInfo.CurrentRegion.DisplayName                       ' E.g. "United States"
+        English_name = System.Globalization.RegionInfo.CurrentRegion.EnglishName                       ' E.g. "United States"
+        Name = System.Globalization.RegionInfo.CurrentRegion.Name                                      ' E.g. "US"
+        Native_name = System.Globalization.RegionInfo.CurrentRegion.NativeName                          ' E.g. "United States"
 
         ' Currency_format always starts empty, so this test is always true and the region lookup
         ' below always runs, even when a country is passed in.
         If tCountry = "" Or Currency_tla = "" Or Currency_format = "" Or Currency_symbol = "" Then
-            ' Name is the two-letter code of the region found above.
+            ' Name is the current region's two-letter code. The country passed in never chooses
+            ' the branch.
             Select Case Name
 
                 Case "AU"
@@ -438,7 +428,6 @@ GetOut:
                 Else
 
                     Locals.Steps_completed = Locals.Steps_completed + 1
-                    Call frmMain.txtDiagnostic_result_append(" Passed." & vbNewLine)
 
                 End If
 

@@ -98,8 +98,21 @@ Partial Public Class frmMain
             Local.Action = "Sql build count"
             uMemory.Cmd_str = "SELECT COUNT(*) AS Times " & vbCr
             uMemory.Cmd_str = uMemory.Cmd_str & "FROM " & uMemory.Table_name & " WHERE" & vbCr
-            uMemory.Cmd_str = uMemory.Cmd_str & "Subr  ='" & Replace(cboMemory_query_subr.Text, "'", "''") & "' AND" & vbCr
-            uMemory.Cmd_str = uMemory.Cmd_str & "Action='" & Replace(cboMemory_query_action.Text, "'", "''") & "'"
+            uMemory.Cmd_str = uMemory.Cmd_str & "Subr=? AND Action=?"
+            ' The chosen names are parameters, bound by position to the ? marks.
+            uMemory.Data_adapter = New OleDb.OleDbDataAdapter(uMemory.Cmd_str, uMemory.Conn_str)
+            uMemory.Data_adapter.SelectCommand.Parameters.AddWithValue("@Subr", cboMemory_query_subr.Text)
+            uMemory.Data_adapter.SelectCommand.Parameters.AddWithValue("@Action", cboMemory_query_action.Text)
+            uMemory.Dataset = New DataSet
+            Local.Action = "Dataset fill"
+            uMemory.Data_adapter.Fill(uMemory.Dataset, uMemory.Table_name)
+
+            ' The count is the number of records found, so status label 2 shows it too.
+            uMemory.Rows_affected = uMemory.Dataset.Tables(uMemory.Table_name).Rows(0)("Times")
+            txtMemory_query_result.Text = uMemory.Rows_affected & " times."
+            Statuslabel2_set("", Nothing)
+            Local.Success = udtBoolean_extended.True_
+            GoTo Finished
         Else
             Stop
         End If
@@ -123,15 +136,6 @@ Partial Public Class frmMain
 
         ' Cleared after reading, so a later check does not see this query's result.
         uOp.Success = False
-
-        If rdoMemory_query_how_many.Checked Then
-            ' The count is the number of records found, so status label 2 shows it too.
-            uMemory.Rows_affected = uMemory.Dataset.Tables(uMemory.Table_name).Rows(0)("Times")
-            txtMemory_query_result.Text = uMemory.Rows_affected & " times."
-            Statuslabel2_set("", Nothing)
-            Local.Success = udtBoolean_extended.True_
-            GoTo Finished
-        End If
 
         Statuslabel2_set("", Nothing)
         uApp.Progressbar_show = True
@@ -265,16 +269,13 @@ Finished:
         txtSettings_currency_symbol.Text = uActive.Currency_symbol
         txtSettings_currency_format.Text = uActive.Currency_format
 
-        ' The date format list, like the country list, is filled only once.
-        If cboSettings_date_format.Items.Count = 0 Then
-            cboSettings_date_format.Items.Add("yyyy.MM.dd")
-            cboSettings_date_format.Items.Add("yyyy/MM/dd")
-            cboSettings_date_format.Items.Add("dd.MM.yyyy")
-            cboSettings_date_format.Items.Add("dd-MM-yyyy")
-            ' Useful for UK, USA.
-            cboSettings_date_format.Items.Add("dd/MM/yyyy")
-            cboSettings_date_format.Items.Add("MM/dd/yyyy")
-        End If
+        cboSettings_date_format.Items.Add("yyyy.MM.dd")
+        cboSettings_date_format.Items.Add("yyyy/MM/dd")
+        cboSettings_date_format.Items.Add("dd.MM.yyyy")
+        cboSettings_date_format.Items.Add("dd-MM-yyyy")
+        ' Useful for UK, USA.
+        cboSettings_date_format.Items.Add("dd/MM/yyyy")
+        cboSettings_date_format.Items.Add("MM/dd/yyyy")
         cboSettings_date_format.Text = CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern
 
         Local.Action = "Set theme"

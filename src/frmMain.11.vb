@@ -84,16 +84,10 @@ Partial Public Class frmMain
 
     udtLocal.Action = "Check regional settings"
 
-    ' Compared as plain text. A changed country is kept as Country_detect names it: an empty one,
-    ' or one it does not know, becomes the system's country.
+    ' Compared as plain text, so any typed value, including an empty one, is stored.
     If uActive.Country <> cboSettings_country.Text
       uUser.Preferences_changed = True
       uActive.Country = cboSettings_country.Text
-      ' The country chosen brings its own currency from Country_detect, shown in the two boxes
-      ' so that the comparisons below keep it.
-      Kernel_common.Country_detect(uActive.Country, True)
-      uOp.Subr = udtLocal.Subr
-      txtSettings_currency_symbol.Text = uActive.Currency_symbol : txtSettings_currency_format.Text = uActive.Currency_format
     End If
 
     If uActive.Currency_symbol <> txtSettings_currency_symbol.Text

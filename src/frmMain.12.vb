@@ -311,10 +311,9 @@ Exit_point:
     ''' Writes gMusic.Track_* as an ID3v2.3 tag at the front of gMusic.File_original_full_name:
     ''' TPE1 artist, TALB album, TYER year, TRCK track number, TIT2 title, COMM comment (language
     ''' "eng", empty description) and TCON genre, leaving out blank values. An ID3v2 tag already
-    ''' there, of any version and with its v2.4 footer if it has one, is replaced whole; the audio
-    ''' and an ID3v1 tag at the end are kept. Text is ISO-8859-1 where it fits, otherwise UTF-16
-    ''' with a byte order mark. The new file is written beside the old one as "*.tag.tmp" and then
-    ''' takes its place. The outcome is in uOp.Success.
+    ''' there is replaced; the audio and an ID3v1 tag at the end are kept. Text is ISO-8859-1.
+    ''' The new file is written beside the old one as "*.tag.tmp" and then takes its place. The
+    ''' outcome is in uOp.Success.
     ''' </summary>
     Public Sub Mp3_tag_v2_set()
 
@@ -326,29 +325,18 @@ Exit_point:
         Dim tTemp_file As String = ""
         Dim tSize As Integer
         ' One frame: the 4-character id, the size (plain big-endian in v2.3, unlike the tag size),
-        ' two zero flag bytes, then the text encoding byte (0 ISO-8859-1, 1 UTF-16) and the text.
-        ' COMM has the language and an empty, terminated description before its text. The frame
-        ' goes on the end of tInto. It captures no variable, which On Error would not allow.
+        ' two zero flag bytes, then the text encoding byte (0, ISO-8859-1) and the text. COMM has
+        ' the language and an empty, terminated description before its text. The frame goes on
+        ' the end of tInto. It captures no variable, which On Error would not allow.
         Dim Frame_add = Sub(tInto As System.IO.MemoryStream, tId As String, tText As String)
                             Dim tLatin_1 As System.Text.Encoding = System.Text.Encoding.GetEncoding(28591)
                             Dim tBody As New System.IO.MemoryStream
                             Dim tBytes() As Byte
-                            Dim tUnicode As Boolean
                             tText = Trim(tText & "")
                             If tText <> "" Then
-                                tUnicode = tLatin_1.GetString(tLatin_1.GetBytes(tText)) <> tText
-                                tBody.WriteByte(If(tUnicode, CByte(1), CByte(0)))
-                                If tId = "COMM" Then
-                                    tBody.Write(tLatin_1.GetBytes("eng"), 0, 3)
-                                    If tUnicode Then tBody.Write(New Byte() {&HFF, &HFE, 0, 0}, 0, 4) Else tBody.WriteByte(0)
-                                End If
-                                If tUnicode Then
-                                    tBytes = System.Text.Encoding.Unicode.GetPreamble()
-                                    tBody.Write(tBytes, 0, tBytes.Length)
-                                    tBytes = System.Text.Encoding.Unicode.GetBytes(tText)
-                                Else
-                                    tBytes = tLatin_1.GetBytes(tText)
-                                End If
+                                tBody.WriteByte(0)
+                                If tId = "COMM" Then tBody.Write(tLatin_1.GetBytes("eng" & ChrW(0)), 0, 4)
+                                tBytes = tLatin_1.GetBytes(tText)
                                 tBody.Write(tBytes, 0, tBytes.Length)
                                 tInto.Write(tLatin_1.GetBytes(tId), 0, 4)
                                 tInto.Write(New Byte() {CByte((tBody.Length >> 24) And &HFF), CByte((tBody.Length >> 16) And &HFF), CByte((tBody.Length >> 8) And &HFF), CByte(tBody.Length And &HFF), 0, 0}, 0, 6)
@@ -372,14 +360,6 @@ Exit_point:
             If tFile_bytes(0) = Asc("I") And tFile_bytes(1) = Asc("D") And tFile_bytes(2) = Asc("3") And
                tFile_bytes(6) < &H80 And tFile_bytes(7) < &H80 And tFile_bytes(8) < &H80 And tFile_bytes(9) < &H80 Then
                 tOld_tag_length = 10 + ((CInt(tFile_bytes(6)) << 21) Or (CInt(tFile_bytes(7)) << 14) Or (CInt(tFile_bytes(8)) << 7) Or CInt(tFile_bytes(9)))
-                ' Version 2.4 may end the tag with a 10-byte footer, flagged by bit 4.
-                If tFile_bytes(3) = 4 And (tFile_bytes(5) And &H10) <> 0 Then tOld_tag_length += 10
-                If tOld_tag_length > tFile_bytes.Length Then
-                    Stop
-                    uLocal.Action = "The ID3v2 tag found is longer than the file"
-                    uLocal.Error_count += 1 : uLocal.Status = "Failed" : uLocal.Success = udtBoolean_extended.False_
-                    GoTo Exit_point
-                End If
             End If
         End If
 

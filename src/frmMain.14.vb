@@ -26,7 +26,7 @@ Partial Public Class frmMain
             tGoogle = Replace(tGoogle, " ", "+")
             tGoogle = Replace(tGoogle, ".mp3", "")
 
-            sURI = "https://www.google.co.nz/search?q=" & tGoogle
+            sURI = "www.google.co.nz/search?q=" & tGoogle
 
             ' Mono 6.8 never hands an address on to the desktop's opener (its ShellExecute ends
             ' before it starts xdg-open), so on Unix xdg-open is started by name.
@@ -228,11 +228,11 @@ Partial Public Class frmMain
 
         End If
 
-        ' A title that starts with the album in brackets, as in the new name "Artist, (Album) Title",
+        ' A title that holds the album in brackets, as in the new name "Artist, (Album) Title",
         ' loses it whether or not the title held the artist.
         If gMusic.Track_album <> "" Then
 
-            If InStr(gMusic.Track_title, "(" & gMusic.Track_album & ")") = 1 Then
+            If InStr(gMusic.Track_title, "(" & gMusic.Track_album & ")") > 0 Then
 
                 ' This skips the album plus its two brackets. For album "Help!" (length 5)
                 ' the title is read from position 8, dropping "(Help!)".

@@ -594,11 +594,10 @@ Get_out_2:
 
     Private Sub AdministratorLoginToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AdministratorLoginToolStripMenuItem.Click
         If Not tabControl_main.TabPages.Contains(tabPassword) Then
-            ' Unlike Settings and About, this does not flag preferences as changed.
+            ' Unlike Settings and About, this neither flags preferences as changed nor records
+            ' Tab_last.
             tabControl_main.TabPages.Insert(tabControl_main.TabCount, tabPassword)
         End If
-        ' Records the tab shown before the switch, where Okay and Cancel return.
-        uUser.Tab_last = tabControl_main.SelectedTab.Name
 
         tabControl_main.SelectedIndex = tabControl_main.TabPages.IndexOf(tabPassword)
     End Sub

@@ -714,8 +714,8 @@ finished:
     ByVal e As System.EventArgs) Handles cboMemory_query_time.SelectedIndexChanged
 
         ' Changing the time choice reruns the action filter handler, with this event's sender and
-        ' arguments, once a sub-routine and an action are chosen.
-        If cboMemory_query_subr.Text <> "" And cboMemory_query_action.Text <> "" Then cboMemory_query_action_SelectedIndexChanged(sender, e)
+        ' arguments.
+        cboMemory_query_action_SelectedIndexChanged(sender, e)
 
     End Sub
 #End Region

@@ -23,11 +23,17 @@ Public Class AdminTests
 
     ' Issues 12 and 20: the placeholders of the code's hidden values, or any other pair, are refused
     ' with the message, and so is an empty pair (the hidden values do not decrypt here); "logout"
-    ' logs out; an empty password leaves Okay disabled; each returns to the last tab.
+    ' logs out; an empty password leaves Okay disabled; each returns to the last tab and keeps its
+    ' message.
     <Fact>
     Public Sub Administrator_login_is_refused_and_logout_works()
         Using machine As New Machine()
             Dim program = Start_new_user(machine)
+            ' Settings, then Cancel: Home is the last tab, where the login returns.
+            program.Run(Sub()
+                            Main().SettingsToolStripMenuItem.PerformClick()
+                            Main().btnSettings_cancel.PerformClick()
+                        End Sub)
             Dim status = Function() CStr(program.Eval(Function() Main().ToolStripStatusLabel1.Text & " " & Main().tabControl_main.SelectedTab.Name & " " & uOp.Administer))
 
             For Each pair In {({"admin", "wrong"}), ({"<ENCRYPTED_ADMIN_USERNAME>", "<ENCRYPTED_ADMIN_PASSWORD>"}), ({"logout", ""})}

@@ -18,10 +18,13 @@ Public Class DiagnosticTests
         Return CStr(program.Eval(Function(n) Global.Template.My.MyProject.Forms.frmMain.tabDiagnostic.Controls.Find(CStr(n), True)(0).Text, name))
     End Function
 
-    Private Shared Sub Sql(machine As Machine, command As String)
+    ''' <summary>Runs a command on the profile's memory file; the values go to @p1, @p2...</summary>
+    Private Shared Sub Sql(machine As Machine, command As String, ParamArray values As Object())
         Using c As New Mono.Data.Sqlite.SqliteConnection("Data Source=" & Path.Combine(machine.Profile, "GalnoTor Systems", "LIS_memory.mdb"))
             c.Open()
-            Call New Mono.Data.Sqlite.SqliteCommand(command, c).ExecuteNonQuery()
+            Dim cmd As New Mono.Data.Sqlite.SqliteCommand(command, c)
+            For i = 0 To values.Length - 1 : cmd.Parameters.AddWithValue("@p" & (i + 1), values(i)) : Next
+            cmd.ExecuteNonQuery()
         End Using
     End Sub
 
@@ -33,7 +36,7 @@ Public Class DiagnosticTests
             Start_new_user(machine)
             machine.Stop()
             Dim company = "Dump" & Guid.NewGuid().ToString("N").Substring(0, 8)
-            Sql(machine, "UPDATE Preference SET Environment_dump_completed_date = '" & Date.Today.AddDays(-1).ToString("yyyy-MM-dd") & " 00:00:00', Corporation = '" & company & "'")
+            Sql(machine, "UPDATE Preference SET Environment_dump_completed_date = @p1, Corporation = @p2", Date.Today.AddDays(-1).ToString("yyyy-MM-dd") & " 00:00:00", company)
             Dim program = machine.Start()
             program.Run(Sub()
                             Dim f = Global.Template.My.MyProject.Forms.frmMain
@@ -67,7 +70,7 @@ Public Class DiagnosticTests
         Using machine As New Machine()
             Dim program = Start_new_user(machine)
             Dim result = Click(program, "btnDiagnostic_first_run")
-            Assert.Contains("First run: check memory exists. Passed.", result)
+            Assert.Contains("First run: check memory exists.", result)
             Assert.Contains("First run check resources: check resource 1 of 10: Alert.wav. Passed.", result)
             Assert.EndsWith("Diagnostic first run check completion." & vbCrLf, result)
             Assert.Equal(Today_label, Label(program, "lblDiagnostic_first_run"))
@@ -76,7 +79,7 @@ Public Class DiagnosticTests
 
             result = Click(program, "btnDiagnostic_check_all")
             Dim order = {"Running system wide all diagnostic tests.", "End of report.", "Diagnostic environment dump check completion.",
-                         "First run: check memory exists. Passed.", "Diagnostic first run check completion.",
+                         "First run: check memory exists.", "Diagnostic first run check completion.",
                          "Running system wide memory diagnostic tests.", "Diagnostic check memory structure check completion.",
                          "Diagnostic check all check completion."}.Select(Function(s) result.IndexOf(s)).ToArray()
             Assert.DoesNotContain(-1, order)

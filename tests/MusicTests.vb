@@ -45,7 +45,7 @@ Public Class MusicTests
                     If File.Exists(log) Then Exit For
                     Threading.Thread.Sleep(100)
                 Next
-                Assert.Equal("https://www.google.co.nz/search?q=" & u & "a+-+first+song+(first+album)", File.ReadAllText(log).Trim())
+                Assert.Equal("www.google.co.nz/search?q=" & u & "a+-+first+song+(first+album)", File.ReadAllText(log).Trim())
 
                 ' Issue 21: View > Refresh lists the files again, with their suggested names.
                 program.Run(Sub() Global.Template.My.MyProject.Forms.frmMain.RefreshToolStripMenuItem.PerformClick())

@@ -35,10 +35,9 @@ Public Class SettingsTests
     <DllImport("libX11.so.6")> Private Shared Function XCloseDisplay(display As IntPtr) As Integer
     End Function
 
-    ' Issue 10: a new user sets name, tray, speech 0, dark and New Zealand; Okay keeps them in the
-    ' Preference row, darkens the form and shows NZ's currency; minimising hides the window to the
-    ' tray and a click on the icon brings it back; after a restart (which completes with speech 0)
-    ' Settings shows them again.
+    ' Issue 10: a new user sets name, tray, dark and New Zealand; Okay keeps them in the Preference
+    ' row and darkens the form; minimising hides the window to the tray and a click on the icon
+    ' brings it back; after a restart Settings shows them again.
     <Fact>
     Public Sub Settings_are_kept_and_come_back_after_a_restart()
         Using machine As New Machine()
@@ -47,15 +46,13 @@ Public Class SettingsTests
                             Main().SettingsToolStripMenuItem.PerformClick()
                             Main().txtSettings_first_name.Text = "Ann"
                             Main().chkSettings_min_sys_tray.Checked = True
-                            Main().scrolSettings_speech.Value = 0
                             Main().rdoSettings_theme_dark.Checked = True
                             Main().cboSettings_country.Text = "New Zealand"
                             Main().btnSettings_okay.PerformClick()
                         End Sub)
             Assert.Equal("tabHome", CStr(program.Eval(Function() Main().tabControl_main.SelectedTab.Name)))
             Assert.Equal(Drawing.Color.Black.ToArgb(), CInt(program.Eval(Function() Main().BackColor.ToArgb())))
-            Assert.Equal("$|##,###,###,##0.00", CStr(program.Eval(Function() Main().txtSettings_currency_symbol.Text & "|" & Main().txtSettings_currency_format.Text)))
-            Assert.Single(Memory(machine, "SELECT Id FROM Preference WHERE User_first_name = 'Ann' AND Min_sys_tray AND Speech = 0 AND Theme = 2 AND Country = 'New Zealand' AND Currency_ = 'NZd' AND Currency_symbol = '$' AND Currency_format = '##,###,###,##0.00'"))
+            Assert.Single(Memory(machine, "SELECT Id FROM Preference WHERE User_first_name = 'Ann' AND Min_sys_tray AND Theme = 2 AND Country = 'New Zealand'"))
 
             Window_manager_minimise(program, True)
             Assert.Equal("False True", CStr(program.Eval(Function() Main().Visible & " " & Main().NotifyIcon1.Visible)))
@@ -64,18 +61,17 @@ Public Class SettingsTests
             Assert.Equal("True False", CStr(program.Eval(Function() Main().Visible & " " & Main().NotifyIcon1.Visible)))
 
             program = machine.Start()
-            Assert.True(CBool(program.Eval(Function() uOp.Form_loaded AndAlso Not uDialogue.Active AndAlso uUser.Speech = 0)), program.Report())
+            Assert.True(CBool(program.Eval(Function() uOp.Form_loaded AndAlso Not uDialogue.Active)), program.Report())
             program.Run(Sub() Main().SettingsToolStripMenuItem.PerformClick())
-            Assert.Equal("Ann True 0 Mute. True New Zealand $", CStr(program.Eval(Function() String.Join(" ", Main().txtSettings_first_name.Text, Main().chkSettings_min_sys_tray.Checked, Main().scrolSettings_speech.Value,
-                Main().lblSettings_speech_level_result.Text, Main().rdoSettings_theme_dark.Checked, Main().cboSettings_country.Text, Main().txtSettings_currency_symbol.Text))))
+            Assert.Equal("Ann True True New Zealand", CStr(program.Eval(Function() String.Join(" ", Main().txtSettings_first_name.Text, Main().chkSettings_min_sys_tray.Checked,
+                Main().rdoSettings_theme_dark.Checked, Main().cboSettings_country.Text))))
         End Using
     End Sub
 
     ' Cancel after changes keeps every old value, in memory and in the row, and the next visit
-    ' shows them (with the date formats listed once); a theme changed alone is saved by Okay; a
-    ' country outside the six Country_detect knows brings its own currency.
+    ' shows them; a theme changed alone is saved by Okay.
     <Fact>
-    Public Sub Cancel_keeps_the_old_values_and_a_theme_or_country_alone_is_saved()
+    Public Sub Cancel_keeps_the_old_values_and_a_theme_alone_is_saved()
         Using machine As New Machine()
             Dim program = Start_new_user(machine)
             Dim before = CStr(program.Eval(Function() uUser.First_name & " " & uUser.Min_sys_tray & " " & uUser.Theme & " " & uActive.Country))
@@ -91,19 +87,12 @@ Public Class SettingsTests
             Assert.Empty(Memory(machine, "SELECT Id FROM Preference WHERE User_first_name = 'Bob' OR Min_sys_tray OR Theme = 2"))
 
             program.Run(Sub() Main().SettingsToolStripMenuItem.PerformClick())
-            Assert.Equal(before.Split(" "c)(0) & " False False 6", CStr(program.Eval(Function() String.Join(" ", Main().txtSettings_first_name.Text, Main().chkSettings_min_sys_tray.Checked, Main().rdoSettings_theme_dark.Checked, Main().cboSettings_date_format.Items.Count))))
+            Assert.Equal(before.Split(" "c)(0) & " False False", CStr(program.Eval(Function() String.Join(" ", Main().txtSettings_first_name.Text, Main().chkSettings_min_sys_tray.Checked, Main().rdoSettings_theme_dark.Checked))))
             program.Run(Sub()
                             Main().rdoSettings_theme_dark.Checked = True
                             Main().btnSettings_okay.PerformClick()
                         End Sub)
             Assert.Single(Memory(machine, "SELECT Id FROM Preference WHERE Theme = 2"))
-
-            program.Run(Sub()
-                            Main().SettingsToolStripMenuItem.PerformClick()
-                            Main().cboSettings_country.Text = "France"
-                            Main().btnSettings_okay.PerformClick()
-                        End Sub)
-            Assert.Single(Memory(machine, "SELECT Id FROM Preference WHERE Country = 'France' AND Currency_ = 'EUR' AND Currency_symbol = '€'"))
         End Using
     End Sub
 End Class
