@@ -1,15 +1,14 @@
 ' Stand-in for System.Speech.Synthesis (System.Speech.dll, the Windows speech engine), which Mono
-' does not have. There is no voice device here: the one installed voice speaks nowhere, and the
-' synthesizer keeps what it was last asked to say. Used by Kernel_common.vb:11 (mSpeech),
-' Kernel_common.4.vb Speak_it, Kernel_common.10.vb and Kernel_common.12.vb.
+' does not have. There is no voice device here: the one installed voice speaks nowhere. Used by
+' Kernel_common.vb:11 (mSpeech), Kernel_common.4.vb Speak_it, Kernel_common.10.vb and
+' Kernel_common.12.vb.
 
 Imports System.Collections.ObjectModel
 
 Namespace Global.System.Speech.Synthesis
 
     ''' <summary>
-    ''' A speech synthesizer with a single voice and no sound output. Speak and SpeakAsync record
-    ''' the text in LastSpoken, so a test can see what the program said.
+    ''' A speech synthesizer with a single voice and no sound output.
     ''' </summary>
     Public Class SpeechSynthesizer
 
@@ -55,16 +54,10 @@ Namespace Global.System.Speech.Synthesis
         End Sub
 
         ''' <summary>
-        ''' The text last given to Speak or SpeakAsync, or Nothing before the first.
-        ''' </summary>
-        Public ReadOnly Property LastSpoken As String
-
-        ''' <summary>
         ''' Says textToSpeak and returns when it has been said (at once, as nothing is heard).
         ''' </summary>
         Public Sub Speak(textToSpeak As String)
             If textToSpeak Is Nothing Then Throw New ArgumentNullException(NameOf(textToSpeak))
-            _LastSpoken = textToSpeak
         End Sub
 
         ''' <summary>

@@ -34,7 +34,7 @@ Public Class ExitTests
             End Using
             Dim program = machine.Start()
             Assert.Equal(saved, CStr(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.Left & "," & Global.Template.My.MyProject.Forms.frmMain.Top & "," & Global.Template.My.MyProject.Forms.frmMain.Width & "," & Global.Template.My.MyProject.Forms.frmMain.Height)))
-            Assert.Equal("Welcome back to Template.", Greeting(program))
+            Assert.Equal("Welcome back to Template.", Greeting(machine))
         End Using
     End Sub
 
@@ -54,9 +54,11 @@ Public Class ExitTests
         End Using
     End Sub
 
-    ''' <summary>The greeting spoken at the start, from "Welcome".</summary>
-    Private Shared Function Greeting(program As Driver) As String
-        Return CStr(program.Eval(Function() Mid(Kernel_common.mSpeech.LastSpoken, InStr(Kernel_common.mSpeech.LastSpoken, "Welcome"))))
+    ''' <summary>The last greeting spoken, from "Welcome", as the text log keeps it ("Speak it ...
+    ''' Extra: Good morning, Ann. Welcome back to Template. Success: ...").</summary>
+    Private Shared Function Greeting(machine As Machine) As String
+        Dim said = Text_log(machine).Substring(Text_log(machine).LastIndexOf("Welcome"))
+        Return said.Substring(0, said.IndexOf(" Success:"))
     End Function
 
     ''' <summary>Starts Template.exe on the machine's profile and waits until its start completes.</summary>

@@ -47,7 +47,8 @@ Public Module Started
 End Module
 
 Public Class StartTests
-    ' Issue 7: a new user's start comes up ready with the wizard; the session is logged in the text
+    ' Issue 7: a new user's start comes up ready with the wizard, the main form's tabs and icons
+    ' (its resources); the session is logged in the text
     ' log and the memory; the registration request reaches support; the second start asks for
     ' nothing and is in the trial. (Welcome back follows an exit: see ExitTests.)
     <Fact>
@@ -58,6 +59,8 @@ Public Class StartTests
             Assert.Equal("tabFirst_run_wizard", CStr(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.tabControl_top.SelectedTab.Name)))
             Assert.StartsWith("First run wizard step 1 of 5.", CStr(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.txtFRW.Text)))
             Assert.Equal("Home", CStr(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.tabControl_main.SelectedTab.Text)))
+            Assert.Equal("Home About Diagnostic Password Memory Query Settings System Information Music Play Bot", CStr(program.Eval(Function() String.Join(" ", Global.Template.My.MyProject.Forms.frmMain.tabControl_main.TabPages.Cast(Of System.Windows.Forms.TabPage)().Select(Function(t) t.Text)))))
+            Assert.True(CBool(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.Icon IsNot Nothing AndAlso Global.Template.My.MyProject.Forms.frmMain.NotifyIcon1.Icon IsNot Nothing)))
             Assert.Contains("Template session begin", Text_log(machine))
             Assert.Single(Memory(machine, "SELECT Action FROM Template_log WHERE Action LIKE 'Template session begin%'"))
             Dim request = Assert.Single(Mail_holding(email))
