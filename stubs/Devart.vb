@@ -16,26 +16,17 @@ Namespace Global.Devart.Data.SQLite
     ''' Compress, Password and the rest are accepted and ignored.
     ''' </summary>
     Public Class SQLiteConnection
-        Implements IDisposable
 
-        Private mConnection_string As String = ""
+        Private ReadOnly mConnection_string As String = ""
         Private mInner As Global.Mono.Data.Sqlite.SqliteConnection
 
         Public Sub New()
         End Sub
 
-        Public Sub New(ByVal connectionString As String)
+        ''' <summary>The adapter's own connection.</summary>
+        Friend Sub New(ByVal connectionString As String)
             mConnection_string = If(connectionString, "")
         End Sub
-
-        Public Property ConnectionString As String
-            Get
-                Return mConnection_string
-            End Get
-            Set(ByVal value As String)
-                mConnection_string = If(value, "")
-            End Set
-        End Property
 
         Public ReadOnly Property State As Global.System.Data.ConnectionState
             Get
@@ -76,10 +67,6 @@ Namespace Global.Devart.Data.SQLite
             End If
         End Sub
 
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Close()
-        End Sub
-
         Friend ReadOnly Property Inner As Global.Mono.Data.Sqlite.SqliteConnection
             Get
                 Return mInner
@@ -88,19 +75,6 @@ Namespace Global.Devart.Data.SQLite
     End Class
 
     Public Class SQLiteCommand
-        Implements IDisposable
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal commandText As String)
-            Me.CommandText = commandText
-        End Sub
-
-        Public Sub New(ByVal commandText As String, ByVal connection As SQLiteConnection)
-            Me.CommandText = commandText
-            Me.Connection = connection
-        End Sub
 
         Public Property Connection As SQLiteConnection
         Public Property CommandType As Global.System.Data.CommandType = Global.System.Data.CommandType.Text
@@ -118,9 +92,6 @@ Namespace Global.Devart.Data.SQLite
                 Throw SQLiteException.From(ex)
             End Try
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
     ''' <summary>Fills a DataSet through its own connection, made from the connection string.</summary>
@@ -150,7 +121,7 @@ Namespace Global.Devart.Data.SQLite
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
-            mConnection.Dispose()
+            mConnection.Close()
         End Sub
     End Class
 
@@ -162,7 +133,7 @@ Namespace Global.Devart.Data.SQLite
     Public Class SQLiteException
         Inherits DbException
 
-        Public Sub New(ByVal message As String, ByVal inner As Exception)
+        Friend Sub New(ByVal message As String, ByVal inner As Exception)
             MyBase.New(message, inner)
         End Sub
 

@@ -50,7 +50,7 @@ Namespace Global.System.Device.Location
     ''' </summary>
     Public Class GeoCoordinate
 
-        Public Shared ReadOnly Unknown As New GeoCoordinate(Double.NaN, Double.NaN)
+        Friend Shared ReadOnly Unknown As New GeoCoordinate(Double.NaN, Double.NaN)
 
         Private Sub New(latitude As Double, longitude As Double)
             Me.Latitude = latitude

@@ -13,8 +13,8 @@ Imports System.IO
 Namespace Global.SHDocVw
 
     ''' <summary>
-    ''' A browser without a window or a network: Navigate keeps the address, and Document is then an
-    ''' empty page. The window settings are kept but show nothing.
+    ''' A browser without a window or a network: after Navigate, Document is an empty page. The
+    ''' window settings are kept but show nothing.
     ''' </summary>
     Public Class InternetExplorer
         Public Property AddressBar As Boolean = True
@@ -23,11 +23,9 @@ Namespace Global.SHDocVw
         Public Property ToolBar As Integer = 1
         Public Property Visible As Boolean
         Public ReadOnly Property Busy As Boolean
-        Public ReadOnly Property LocationURL As String
         Public ReadOnly Property Document As Object
 
         Public Sub Navigate(URL As String)
-            _LocationURL = URL
             _Document = New mshtml.HTMLDocument()
         End Sub
 
