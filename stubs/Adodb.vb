@@ -1,9 +1,8 @@
 ' STAND-IN for the COM libraries ADODB (Microsoft ActiveX Data Objects), ADOX (Microsoft ADO Ext. for
-' DDL and Security) and DAO (Microsoft DAO 3.6). These are not the real libraries. They work on the
-' same database file through the System.Data.OleDb stand-in (stubs/OleDb.vb), so Jet SQL runs on the
-' SQLite file. Only the members used in src/Database_adodb.vb, src/Database_adox.vb,
-' src/Database_DAO.vb and src/Database_type.vb are here (plus DBEngine.OpenDatabase and
-' Database.TableDefs, DAO's way to reach a TableDef).
+' DDL and Security) and DAO (Microsoft DAO 3.6). These are not the real libraries. ADODB and ADOX
+' work on the same database file through the System.Data.OleDb stand-in (stubs/OleDb.vb), so Jet SQL
+' runs on the SQLite file; DAO has only the types src declares. Only the members used in
+' src/Database_adodb.vb, src/Database_adox.vb, src/Database_DAO.vb and src/Database_type.vb are here.
 Option Strict On
 Option Explicit On
 
@@ -13,52 +12,31 @@ Imports System.Data.OleDb
 Namespace Global.ADODB
 
     Public Enum CursorLocationEnum
-        adUseNone = 1
         adUseServer = 2
         adUseClient = 3
     End Enum
 
     Public Enum CursorTypeEnum
-        adOpenUnspecified = -1
-        adOpenForwardOnly = 0
-        adOpenKeyset = 1
         adOpenDynamic = 2
         adOpenStatic = 3
     End Enum
 
     Public Enum LockTypeEnum
-        adLockUnspecified = -1
         adLockReadOnly = 1
-        adLockPessimistic = 2
         adLockOptimistic = 3
         adLockBatchOptimistic = 4
     End Enum
 
     Public Enum IsolationLevelEnum
-        adXactUnspecified = -1
-        adXactChaos = 16
-        adXactBrowse = 256
-        adXactReadUncommitted = 256
-        adXactCursorStability = 4096
         adXactReadCommitted = 4096
-        adXactRepeatableRead = 65536
-        adXactIsolated = 1048576
         adXactSerializable = 1048576
     End Enum
 
     Public Enum ConnectModeEnum
-        adModeUnknown = 0
-        adModeRead = 1
-        adModeWrite = 2
         adModeReadWrite = 3
-        adModeShareDenyRead = 4
-        adModeShareDenyWrite = 8
-        adModeShareExclusive = 12
-        adModeShareDenyNone = 16
     End Enum
 
     Public Enum SchemaEnum
-        adSchemaColumns = 4
         adSchemaTables = 20
     End Enum
 
@@ -74,9 +52,9 @@ Namespace Global.ADODB
         Public Property Provider As String = "MSDASQL"
         Public Property ConnectionTimeout As Integer = 15
         Public Property IsolationLevel As IsolationLevelEnum = IsolationLevelEnum.adXactReadCommitted
-        Public Property Mode As ConnectModeEnum = ConnectModeEnum.adModeUnknown
+        Public Property Mode As ConnectModeEnum
 
-        Public Sub Open(Optional ByVal ConnectionString As String = "", Optional ByVal UserID As String = "", Optional ByVal Password As String = "", Optional ByVal Options As Integer = -1)
+        Public Sub Open(ByVal ConnectionString As String)
             If ConnectionString <> "" Then Me.ConnectionString = ConnectionString
             Dim tText = Me.ConnectionString
             If tText.IndexOf("="c) < 0 Then tText = "Data Source=" & tText
@@ -95,12 +73,6 @@ Namespace Global.ADODB
                                "FROM sqlite_master WHERE type IN ('table', 'view') ORDER BY name")
             Return tRecordset
         End Function
-
-        Public ReadOnly Property State As Integer
-            Get
-                Return If(mConnection IsNot Nothing AndAlso mConnection.State = Global.System.Data.ConnectionState.Open, 1, 0)
-            End Get
-        End Property
 
         Public Sub Close()
             If mConnection IsNot Nothing Then
@@ -131,23 +103,21 @@ Namespace Global.ADODB
         Private mRow As Integer
 
         Public Property CursorLocation As CursorLocationEnum = CursorLocationEnum.adUseServer
-        Public Property CursorType As CursorTypeEnum = CursorTypeEnum.adOpenForwardOnly
+        Public Property CursorType As CursorTypeEnum
         Public Property LockType As LockTypeEnum = LockTypeEnum.adLockReadOnly
         Public Property CacheSize As Integer = 1
         Public Property ActiveConnection As Object
         Public Property Source As Object
 
-        Public Sub Open(Optional ByVal Source As Object = Nothing, Optional ByVal ActiveConnection As Object = Nothing, Optional ByVal CursorType As CursorTypeEnum = CursorTypeEnum.adOpenUnspecified, Optional ByVal LockType As LockTypeEnum = LockTypeEnum.adLockUnspecified, Optional ByVal Options As Integer = -1)
-            If Source IsNot Nothing Then Me.Source = Source
-            If ActiveConnection IsNot Nothing Then Me.ActiveConnection = ActiveConnection
-            Dim tConnection = TryCast(Me.ActiveConnection, Connection)
+        Public Sub Open()
+            Dim tConnection = TryCast(ActiveConnection, Connection)
             If tConnection Is Nothing Then
-                Dim tText = TryCast(Me.ActiveConnection, String)
+                Dim tText = TryCast(ActiveConnection, String)
                 If tText Is Nothing Then Throw New InvalidOperationException("The connection cannot be used to perform this operation. It is either closed or invalid in this context.")
                 tConnection = New Connection
                 tConnection.Open(tText)
             End If
-            Open_on(tConnection, Convert.ToString(Me.Source))
+            Open_on(tConnection, Convert.ToString(Source))
         End Sub
 
         Friend Sub Open_on(ByVal tConnection As Connection, ByVal tSql As String)
@@ -166,18 +136,6 @@ Namespace Global.ADODB
         Public ReadOnly Property EOF As Boolean
             Get
                 Return Rows.Count = 0 OrElse mRow >= Rows.Count
-            End Get
-        End Property
-
-        Public ReadOnly Property BOF As Boolean
-            Get
-                Return Rows.Count = 0 OrElse mRow < 0
-            End Get
-        End Property
-
-        Public ReadOnly Property RecordCount As Integer
-            Get
-                Return Rows.Count
             End Get
         End Property
 
@@ -224,7 +182,6 @@ Namespace Global.ADODB
     End Class
 
     Public Class Fields
-        Implements IEnumerable
 
         Private ReadOnly mTable As Global.System.Data.DataTable
         Private ReadOnly mRow As Integer
@@ -251,27 +208,17 @@ Namespace Global.ADODB
                     tColumn = If(tPosition >= 0 AndAlso tPosition < mTable.Columns.Count, mTable.Columns(tPosition), Nothing)
                 End If
                 If tColumn Is Nothing Then Throw New Global.System.Runtime.InteropServices.COMException("Item cannot be found in the collection corresponding to the requested name or ordinal.", &H800A0CC1)
-                Return New Field(tColumn.ColumnName, If(mRow >= 0 AndAlso mRow < mTable.Rows.Count, mTable.Rows(mRow)(tColumn), Nothing))
+                Return New Field(If(mRow >= 0 AndAlso mRow < mTable.Rows.Count, mTable.Rows(mRow)(tColumn), Nothing))
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Dim tList As New List(Of Field)
-            For i = 0 To Count - 1
-                tList.Add(Item(i))
-            Next
-            Return tList.GetEnumerator()
-        End Function
     End Class
 
     Public Class Field
 
-        Friend Sub New(ByVal tName As String, ByVal tValue As Object)
-            Name = tName
+        Friend Sub New(ByVal tValue As Object)
             Value = tValue
         End Sub
 
-        Public ReadOnly Property Name As String
         Public ReadOnly Property Value As Object
 
         ''' <summary>The value as text (the COM object would give its type name).</summary>
@@ -318,24 +265,6 @@ Namespace Global.ADOX
             mList.Add(tTable)
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return mList.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal Index As Object) As Table
-            Get
-                If TypeOf Index Is String Then
-                    For Each tTable In mList
-                        If String.Equals(tTable.Name, DirectCast(Index, String), StringComparison.OrdinalIgnoreCase) Then Return tTable
-                    Next
-                    Throw New Global.System.Runtime.InteropServices.COMException("Item cannot be found in the collection corresponding to the requested name or ordinal.", &H800A0CC1)
-                End If
-                Return mList(Convert.ToInt32(Index))
-            End Get
-        End Property
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return mList.GetEnumerator()
         End Function
@@ -343,18 +272,15 @@ Namespace Global.ADOX
 
     Public Class Table
 
-        Public Sub New()
-        End Sub
-
         Friend Sub New(ByVal tName As String, ByVal tType As String)
             Name = tName
             Type = tType
         End Sub
 
-        Public Property Name As String = ""
+        Public ReadOnly Property Name As String
 
         ''' <summary>"TABLE", "VIEW" or "SYSTEM TABLE".</summary>
-        Public ReadOnly Property Type As String = "TABLE"
+        Public ReadOnly Property Type As String
     End Class
 
 End Namespace
@@ -365,106 +291,27 @@ Namespace Global.DAO
     Public Class Connection
     End Class
 
-    ''' <summary>DAO's entry point: opens a database file through the OleDb stand-in.</summary>
-    Public Class DBEngine
-
-        Public Function OpenDatabase(ByVal Name As String, Optional ByVal Options As Object = Nothing, Optional ByVal [ReadOnly] As Object = Nothing, Optional ByVal Connect As Object = Nothing) As Database
-            Return New Database(Name)
-        End Function
-    End Class
-
+    ''' <summary>Declared in Database_DAO.vb only; nothing uses its members.</summary>
     Public Class Database
-
-        Private ReadOnly mFile As String
-
-        Friend Sub New(ByVal tFile As String)
-            mFile = tFile
-        End Sub
-
-        Public ReadOnly Property Name As String
-            Get
-                Return mFile
-            End Get
-        End Property
-
-        ''' <summary>The table's definition; error 3265 when there is no such table.</summary>
-        Public ReadOnly Property TableDefs(ByVal Index As String) As TableDef
-            Get
-                Dim tTable As New Global.System.Data.DataTable
-                Using tConnection As New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & mFile)
-                    Using tAdapter As New OleDbDataAdapter("SELECT name FROM pragma_table_info(?)", tConnection)
-                        tAdapter.SelectCommand.Parameters.AddWithValue("@Table", Index)
-                        tAdapter.Fill(tTable)
-                    End Using
-                End Using
-                If tTable.Rows.Count = 0 Then Throw Not_found()
-                Dim tDefinition As New TableDef(Index)
-                For Each tRow As Global.System.Data.DataRow In tTable.Rows
-                    tDefinition.Fields.Add(New Field(Convert.ToString(tRow(0))))
-                Next
-                Return tDefinition
-            End Get
-        End Property
-
-        Public Sub Close()
-        End Sub
-
-        ''' <summary>DAO's error 3265, "Item not found in this collection." (Err.Number 3265).</summary>
-        Friend Shared Function Not_found() As Exception
-            Return New Global.System.Runtime.InteropServices.COMException("Item not found in this collection.", &H800A0CC1)
-        End Function
     End Class
 
+    ''' <summary>Declared in Database_DAO.vb, which reads Fields(name).Name only.</summary>
     Public Class TableDef
 
-        Public Sub New(ByVal tName As String)
-            Name = tName
-        End Sub
-
-        Public ReadOnly Property Name As String
         Public ReadOnly Property Fields As New Fields
     End Class
 
+    ''' <summary>No fields: Item is DAO's error 3265, "Item not found in this collection." (Err.Number 3265).</summary>
     Public Class Fields
-        Implements IEnumerable
 
-        Private ReadOnly mList As New List(Of Field)
-
-        Friend Sub Add(ByVal tField As Field)
-            mList.Add(tField)
-        End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return mList.Count
-            End Get
-        End Property
-
-        ''' <summary>By name or position; error 3265 when there is no such field.</summary>
         Default Public ReadOnly Property Item(ByVal Index As Object) As Field
             Get
-                If TypeOf Index Is String Then
-                    For Each tField In mList
-                        If String.Equals(tField.Name, DirectCast(Index, String), StringComparison.OrdinalIgnoreCase) Then Return tField
-                    Next
-                    Throw Database.Not_found()
-                End If
-                Dim tPosition = Convert.ToInt32(Index)
-                If tPosition < 0 OrElse tPosition >= mList.Count Then Throw Database.Not_found()
-                Return mList(tPosition)
+                Throw New Global.System.Runtime.InteropServices.COMException("Item not found in this collection.", &H800A0CC1)
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return mList.GetEnumerator()
-        End Function
     End Class
 
     Public Class Field
-
-        Public Sub New(ByVal tName As String)
-            Name = tName
-        End Sub
 
         Public ReadOnly Property Name As String
     End Class

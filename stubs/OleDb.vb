@@ -115,16 +115,11 @@ Namespace Global.System.Data.OleDb
     ''' ignored, as in OLE DB.
     ''' </summary>
     Public NotInheritable Class OleDbCommand
-        Implements IDisposable
 
         Private mCommand_text As String = ""
         Private ReadOnly mParameters As New OleDbParameterCollection
 
         Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal cmdText As String)
-            CommandText = cmdText
         End Sub
 
         Public Sub New(ByVal cmdText As String, ByVal connection As OleDbConnection)
@@ -154,27 +149,19 @@ Namespace Global.System.Data.OleDb
 
         ''' <summary>Rows changed by INSERT, UPDATE or DELETE; 0 for CREATE, ALTER and DROP.</summary>
         Public Function ExecuteNonQuery() As Integer
-            Return Jet_sqlite.Execute(Open_connection("ExecuteNonQuery"), Jet_sql(), mParameters)
+            Return Jet_sqlite.Execute(Open_connection("ExecuteNonQuery"), mCommand_text, mParameters)
         End Function
 
         ''' <summary>First column of the first row; Nothing when there is no row.</summary>
         Public Function ExecuteScalar() As Object
-            Dim tResult = Jet_sqlite.Query(Open_connection("ExecuteScalar"), Jet_sql(), mParameters)
+            Dim tResult = Jet_sqlite.Query(Open_connection("ExecuteScalar"), mCommand_text, mParameters)
             If tResult.Rows.Count = 0 OrElse tResult.Names.Count = 0 Then Return Nothing
             Return tResult.Rows(0)(0)
         End Function
 
         ''' <summary>The rows are read in full here, then walked by the reader.</summary>
         Public Function ExecuteReader() As OleDbDataReader
-            Return New OleDbDataReader(Jet_sqlite.Query(Open_connection("ExecuteReader"), Jet_sql(), mParameters))
-        End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
-
-        Friend Function Jet_sql() As String
-            If CommandType = CommandType.TableDirect Then Return "SELECT * FROM [" & mCommand_text & "]"
-            Return mCommand_text
+            Return New OleDbDataReader(Jet_sqlite.Query(Open_connection("ExecuteReader"), mCommand_text, mParameters))
         End Function
 
         Private Function Open_connection(ByVal tMember As String) As OleDbConnection
@@ -186,9 +173,6 @@ Namespace Global.System.Data.OleDb
 
     Public NotInheritable Class OleDbParameter
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(ByVal name As String, ByVal value As Object)
             ParameterName = name
             Me.Value = value
@@ -199,7 +183,6 @@ Namespace Global.System.Data.OleDb
     End Class
 
     Public NotInheritable Class OleDbParameterCollection
-        Implements IEnumerable
 
         Private ReadOnly mList As New List(Of OleDbParameter)
 
@@ -215,15 +198,6 @@ Namespace Global.System.Data.OleDb
             End Get
         End Property
 
-        Default Public ReadOnly Property Item(ByVal parameterName As String) As OleDbParameter
-            Get
-                For Each tParameter In mList
-                    If String.Equals(tParameter.ParameterName, parameterName, StringComparison.OrdinalIgnoreCase) Then Return tParameter
-                Next
-                Throw New IndexOutOfRangeException("An OleDbParameter with ParameterName '" & parameterName & "' is not contained by this OleDbParameterCollection.")
-            End Get
-        End Property
-
         Public Function Add(ByVal value As OleDbParameter) As OleDbParameter
             mList.Add(value)
             Return value
@@ -236,10 +210,6 @@ Namespace Global.System.Data.OleDb
         Public Sub Clear()
             mList.Clear()
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return mList.GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>
@@ -251,13 +221,6 @@ Namespace Global.System.Data.OleDb
 
         Private mOwn_connection As OleDbConnection
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal selectCommand As OleDbCommand)
-            Me.SelectCommand = selectCommand
-        End Sub
-
         Public Sub New(ByVal selectCommandText As String, ByVal selectConnectionString As String)
             mOwn_connection = New OleDbConnection(selectConnectionString)
             SelectCommand = New OleDbCommand(selectCommandText, mOwn_connection)
@@ -268,10 +231,6 @@ Namespace Global.System.Data.OleDb
         End Sub
 
         Public Property SelectCommand As OleDbCommand
-
-        Public Function Fill(ByVal dataSet As DataSet) As Integer
-            Return Fill(dataSet, "Table")
-        End Function
 
         ''' <summary>
         ''' Adds the rows to dataSet's table srcTable, creating it when missing, and returns the
@@ -290,7 +249,7 @@ Namespace Global.System.Data.OleDb
             Dim tWas_closed = tConnection.State <> ConnectionState.Open
             If tWas_closed Then tConnection.Open()
             Try
-                Return Jet_sqlite.Fill_table(dataTable, Jet_sqlite.Query(tConnection, SelectCommand.Jet_sql(), SelectCommand.Parameters))
+                Return Jet_sqlite.Fill_table(dataTable, Jet_sqlite.Query(tConnection, SelectCommand.CommandText, SelectCommand.Parameters))
             Finally
                 If tWas_closed Then tConnection.Close()
             End Try
@@ -303,18 +262,15 @@ Namespace Global.System.Data.OleDb
 
     ''' <summary>Walks rows that ExecuteReader has already read in full.</summary>
     Public NotInheritable Class OleDbDataReader
-        Implements IDisposable
 
         Private ReadOnly mResult As Jet_sqlite.Result
         Private mRow As Integer = -1
-        Private mClosed As Boolean
 
         Friend Sub New(ByVal tResult As Jet_sqlite.Result)
             mResult = tResult
         End Sub
 
         Public Function Read() As Boolean
-            If mClosed Then Throw New InvalidOperationException("Invalid attempt to call Read when reader is closed.")
             If mRow < mResult.Rows.Count Then mRow += 1
             Return mRow < mResult.Rows.Count
         End Function
@@ -325,57 +281,10 @@ Namespace Global.System.Data.OleDb
             End Get
         End Property
 
-        Public ReadOnly Property HasRows As Boolean
-            Get
-                Return mResult.Rows.Count > 0
-            End Get
-        End Property
-
-        Public ReadOnly Property IsClosed As Boolean
-            Get
-                Return mClosed
-            End Get
-        End Property
-
-        Public Function GetName(ByVal ordinal As Integer) As String
-            Return mResult.Names(ordinal)
-        End Function
-
-        Public Function GetOrdinal(ByVal name As String) As Integer
-            For i = 0 To mResult.Names.Count - 1
-                If String.Equals(mResult.Names(i), name, StringComparison.OrdinalIgnoreCase) Then Return i
-            Next
-            Throw New IndexOutOfRangeException(name)
-        End Function
-
         Public Function GetValue(ByVal ordinal As Integer) As Object
             If mRow < 0 OrElse mRow >= mResult.Rows.Count Then Throw New InvalidOperationException("No data exists for the row/column.")
             Return mResult.Rows(mRow)(ordinal)
         End Function
-
-        Public Function IsDBNull(ByVal ordinal As Integer) As Boolean
-            Return TypeOf GetValue(ordinal) Is DBNull
-        End Function
-
-        Default Public ReadOnly Property Item(ByVal ordinal As Integer) As Object
-            Get
-                Return GetValue(ordinal)
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal name As String) As Object
-            Get
-                Return GetValue(GetOrdinal(name))
-            End Get
-        End Property
-
-        Public Sub Close()
-            mClosed = True
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Close()
-        End Sub
     End Class
 
     ''' <summary>
@@ -398,17 +307,17 @@ Namespace Global.System.Data.OleDb
     ''' </summary>
     ''' <remarks>
     ''' Translation of the Jet SQL, outside quoted text:
-    ''' [name] and `name` stay bracketed (SQLite accepts them); "text" becomes 'text';
-    ''' SELECT [DISTINCT] TOP n … becomes SELECT … LIMIT n; DISTINCTROW becomes DISTINCT;
+    ''' [name] stays bracketed (SQLite accepts it); "text" becomes 'text';
+    ''' SELECT TOP n … becomes SELECT … LIMIT n;
     ''' #date# becomes the stored date text; Format(#date#, "…") becomes that date's stored text
     ''' (the time is dropped unless the format has h, n or s) and Format(expr, "yyyy/mm/dd")
     ''' becomes strftime; True and False become -1 and 0; &amp; becomes ||; Chr( becomes char(;
-    ''' DELETE * FROM becomes DELETE FROM; each ? becomes @p1, @p2 … bound from Parameters in order.
-    ''' CREATE TABLE and ALTER TABLE … ADD [COLUMN]: Autoincrement or Counter becomes INTEGER
-    ''' PRIMARY KEY AUTOINCREMENT (ALTER TABLE cannot add a key, so there it is plain INTEGER and NOT
-    ''' NULL / PRIMARY KEY are dropped); Memo, LongText and VARCHAR(MAX) become TEXT; text columns
-    ''' get COLLATE NOCASE, so =, ORDER BY and DISTINCT ignore case as Jet does. Bit, Single,
-    ''' Integer, Date, Time and the rest keep their names, which decide how values are read back.
+    ''' each ? becomes @p1, @p2 … bound from Parameters in order.
+    ''' CREATE TABLE and ALTER TABLE … ADD: Autoincrement becomes INTEGER PRIMARY KEY
+    ''' AUTOINCREMENT (ALTER TABLE cannot add a key, so there it is plain INTEGER and NOT NULL /
+    ''' PRIMARY KEY are dropped); text columns get COLLATE NOCASE, so =, ORDER BY and DISTINCT
+    ''' ignore case as Jet does. Bit, Single, Integer, Date, Time and the rest keep their names,
+    ''' which decide how values are read back.
     ''' Dates are stored as text yyyy-MM-dd HH:mm:ss, so comparisons and ORDER BY work; a time
     ''' alone is stored on Jet's day zero, 1899-12-30. Date parameters are stored so, and so are
     ''' text literals and text parameters compared with (=, &lt;&gt;, &lt;, &gt;, &lt;=, &gt;=),
@@ -758,9 +667,8 @@ Namespace Global.System.Data.OleDb
                         End If
                     Loop
                     tList.Add(New Token(Tk.Str, Sql_literal(tText.ToString())))
-                ElseIf c = "["c OrElse c = "`"c Then
-                    Dim tClose = If(c = "["c, "]"c, "`"c)
-                    While j < n AndAlso tSql(j) <> tClose
+                ElseIf c = "["c Then
+                    While j < n AndAlso tSql(j) <> "]"c
                         j += 1
                     End While
                     j = Math.Min(j + 1, n)
@@ -900,8 +808,6 @@ Namespace Global.System.Data.OleDb
                             k.Kind = Tk.Number : k.Text = "-1"
                         Case "FALSE"
                             k.Kind = Tk.Number : k.Text = "0"
-                        Case "DISTINCTROW"
-                            k.Text = "DISTINCT"
                         Case "CHR", "CHR$"
                             If Is_sym(t, Next_sig(t, i), "(") Then k.Text = "char"
                     End Select
@@ -912,23 +818,17 @@ Namespace Global.System.Data.OleDb
 
             Translate_format(t)
 
-            ' SELECT [DISTINCT] TOP n … → SELECT … LIMIT n.
+            ' SELECT TOP n … → SELECT … LIMIT n.
             Dim tLimit As String = Nothing
             If tPrep.Verb = "SELECT" Then
                 Dim k = Next_sig(t, tFirst)
-                If Is_word(t, k, "DISTINCT") OrElse Is_word(t, k, "ALL") Then k = Next_sig(t, k)
                 Dim tCount = Next_sig(t, k)
                 If Is_word(t, k, "TOP") AndAlso tCount >= 0 AndAlso t(tCount).Kind = Tk.Number Then
                     tLimit = t(tCount).Text
-                    Dim tLast = tCount
-                    If Is_word(t, Next_sig(t, tCount), "PERCENT") Then tLast = Next_sig(t, tCount)
-                    t.RemoveRange(k, tLast - k + 1)
+                    t.RemoveRange(k, tCount - k + 1)
                     If k < t.Count AndAlso t(k).Kind = Tk.Space Then t.RemoveAt(k)
                 End If
             End If
-
-            ' DELETE * FROM → DELETE FROM.
-            If tPrep.Verb = "DELETE" AndAlso Is_sym(t, Next_sig(t, tFirst), "*") Then t.RemoveAt(Next_sig(t, tFirst))
 
             ' The table the statement is about.
             Dim tTable_at = -1
@@ -1093,12 +993,11 @@ Namespace Global.System.Data.OleDb
             t.InsertRange(tOpen + 1, tNew)
         End Sub
 
-        ''' <summary>ALTER TABLE t ADD [COLUMN] def: the definition in SQLite's words.</summary>
+        ''' <summary>ALTER TABLE t ADD def: the definition in SQLite's words.</summary>
         Private Shared Sub Translate_alter(ByVal t As List(Of Token), ByVal tTable_at As Integer)
             Dim tAdd = Next_sig(t, tTable_at)
             If Not Is_word(t, tAdd, "ADD") Then Return
             Dim tStart = Next_sig(t, tAdd)
-            If Is_word(t, tStart, "COLUMN") Then tStart = Next_sig(t, tStart)
             If tStart < 0 Then Return
             Dim tEnd = t.Count - 1
             While tEnd > tStart AndAlso (t(tEnd).Kind = Tk.Space OrElse Is_sym(t, tEnd, ";"))
@@ -1110,8 +1009,8 @@ Namespace Global.System.Data.OleDb
         End Sub
 
         ''' <summary>
-        ''' One column definition: Jet type words to SQLite's, COLLATE NOCASE on text, Autoincrement
-        ''' as the rowid key. tAlter: ALTER TABLE ADD cannot add a key or NOT NULL, so they go.
+        ''' One column definition: Autoincrement as INTEGER, the rowid key, and COLLATE NOCASE on
+        ''' text. tAlter: ALTER TABLE ADD cannot add a key or NOT NULL, so they go.
         ''' </summary>
         Private Shared Function Column_definition(ByVal d As List(Of Token), ByVal tAlter As Boolean, ByVal tTable_has_key As Boolean) As List(Of Token)
             Dim tName = Next_sig(d, -1)
@@ -1129,13 +1028,9 @@ Namespace Global.System.Data.OleDb
             Dim tAuto = False
             Dim tNew_type As String = Nothing
             Select Case tWord
-                Case "AUTOINCREMENT", "COUNTER", "IDENTITY"
+                Case "AUTOINCREMENT"
                     tNew_type = "INTEGER"
                     tAuto = True
-                Case "MEMO", "LONGTEXT", "LONGCHAR", "NOTE", "HYPERLINK"
-                    tNew_type = "TEXT"
-                Case "VARCHAR", "NVARCHAR", "CHAR", "NCHAR", "TEXT"
-                    If tType_text.ToString().ToUpperInvariant().Contains("MAX") Then tNew_type = "TEXT"
             End Select
             If tNew_type Is Nothing Then tNew_type = tType_text.ToString()
 
