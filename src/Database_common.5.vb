@@ -171,9 +171,7 @@ Select_row:
         uOp.Success = False
 
         uApp.Preferences_loaded = True
-
-Exit_sub:
-        GoTo Exit_sub_
+        GoTo Exit_sub
 
 Error_handler:
         uLoc.Error_number = Err.Number : uLoc.Error_description = Err.Description : uLoc.Error_source = Err.Source
@@ -204,9 +202,9 @@ Error_handler:
                 End Select
             End If
         End If
-        Resume Exit_sub_
+        Resume Exit_sub
 
-Exit_sub_:
+Exit_sub:
         If uLoc.Status = "Cancelled" Or uLoc.Status = "Failed" Then uLoc.Success = udtBoolean_extended.False_ Else uLoc.Status = "Completion"
         If uLoc.Action = "" And uLoc.Status <> "Cancelled" And uLoc.Status <> "Failed" Then uLoc.Action = uLoc.Status
         If uLoc.Error_count > 0 Or uLoc.Status = "Cancelled" Or uLoc.Status = "Failed" Or uOp.Event_ = "" Or uError.Number <> Nothing Or uApp.Terminating > 0 Then uLoc.Success = udtBoolean_extended.False_ Else uLoc.Success = udtBoolean_extended.True_
