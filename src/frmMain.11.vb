@@ -503,10 +503,11 @@ Partial Public Class frmMain
 
     udtFile_this.File_path = gMusic.Path_start
 
-    ' These buttons start disabled; nothing in this preparation enables them.
-    btnMusic_swap.Enabled = False
-    btnMusic_save_one.Enabled = False
-    btnMusic_Google_it.Enabled = False
+    ' These buttons use the grid's current row, so they start disabled unless rows are listed
+    ' from an earlier visit.
+    btnMusic_swap.Enabled = dgvMusic_naming.Rows.Count > 0
+    btnMusic_save_one.Enabled = dgvMusic_naming.Rows.Count > 0
+    btnMusic_Google_it.Enabled = dgvMusic_naming.Rows.Count > 0
 
     'Set button defaults:
     Me.AcceptButton = btnMusic_save_one                                         'Save

@@ -58,6 +58,8 @@ Partial Public Class frmMain
         gMusic.Track_title = ""
         gMusic.Track_year = ""
 
+        ' Variable_update reads this result.
+        uOp.Success = True
         uOp.Subr = ""
 
     End Sub
@@ -101,6 +103,13 @@ Partial Public Class frmMain
 
                 gMusic.Track_artist = Trim(Strings.Left(gMusic.File_new_name, InStr(gMusic.File_new_name, ",") - 1))
                 gMusic.Track_title = Trim(Mid(gMusic.File_new_name, InStr(gMusic.File_new_name, ",") + 1))
+                ' An artist in the form made below of "The Kinks", "Kinks, The", keeps its ", The".
+                If Strings.Left(gMusic.Track_title, 4) = "The," Then
+
+                    gMusic.Track_artist = gMusic.Track_artist & ", The"
+                    gMusic.Track_title = Trim(Mid(gMusic.Track_title, 5))
+
+                End If
 
             ElseIf InStr(gMusic.File_new_name, " - ") > 0 Then
 

@@ -26,6 +26,16 @@ Public Class MusicTests
                               u & "b - second song.mp3 | " & v & "b, Second Song",
                               u & "sub\" & u & "c - third song.mp3 | " & v & "c, Third Song"}, Rows(program, u))
 
+                ' Issues 21 and 27: View > Refresh, right after the tab was chosen, lists the files
+                ' again with a file added meanwhile, and ends at "ready".
+                Mp3_make(u & "d - fourth song.mp3", "", "", "")
+                program.Run(Sub() Global.Template.My.MyProject.Forms.frmMain.RefreshToolStripMenuItem.PerformClick())
+                Assert.Equal({u & "a - first song (first album).mp3 | " & v & "a, First Song (First Album)",
+                              u & "b - second song.mp3 | " & v & "b, Second Song",
+                              u & "d - fourth song.mp3 | " & v & "d, Fourth Song",
+                              u & "sub\" & u & "c - third song.mp3 | " & v & "c, Third Song"}, Rows(program, u))
+                Assert.Equal("Template: ready.", CStr(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.ToolStripStatusLabel1.Text)))
+
                 Select_row(program, u & "sub\")
                 Assert.Equal({v & "c | Old artist", " | ", " | 1999", " | ", "Third Song | Old three", " | ", " | Pop"}, Details(program))
                 Click(program, "btnMusic_swap")
@@ -46,13 +56,6 @@ Public Class MusicTests
                     Threading.Thread.Sleep(100)
                 Next
                 Assert.Equal("www.google.co.nz/search?q=" & u & "a+-+first+song+(first+album)", File.ReadAllText(log).Trim())
-
-                ' Issue 21: View > Refresh lists the files again, with their suggested names.
-                program.Run(Sub() Global.Template.My.MyProject.Forms.frmMain.RefreshToolStripMenuItem.PerformClick())
-                Assert.Equal({u & "a - first song (first album).mp3 | " & v & "a, First Song (First Album)",
-                              u & "b - second song.mp3 | " & v & "b, Second Song",
-                              u & "sub\" & u & "c - third song.mp3 | " & v & "c, Third Song"}, Rows(program, u))
-                Assert.Equal("Template: ready.", CStr(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.ToolStripStatusLabel1.Text)))
             End Using
         Finally
             Clean(u)
@@ -60,25 +63,36 @@ Public Class MusicTests
     End Sub
 
     ' Issue 15: Save One asks for the name, writes the tag, moves the file (here from a sub-folder)
-    ' to Music\<Artist>\<Album>\<new name>.mp3 and removes its row.
+    ' to Music\<Artist>\<Album>\<new name>.mp3 and removes its row. Issue 27: its buttons work on a
+    ' return visit to the tab, and a "The ..." artist's proposal is saved as it stands.
     <Fact>
     Public Sub Save_one_moves_the_file_under_artist_and_album_with_its_new_tag()
         Dim u = Unique()
         Try
             Mp3_make(u & "sub/" & u & "c - third song (the album).mp3", "Old three", "Old artist", "")
+            Mp3_make(u & "sub/the " & u & "k - lola ceo (lola versus powerman).mp3", "Lola", "The " & u & "k", "Lola Versus Powerman")
             Using machine As New Machine()
                 Dim program = Music_tab(machine)
                 Dim v = StrConv(u, VbStrConv.ProperCase)
-                Select_row(program, u & "sub\")
+                program.Run(Sub() Global.Template.My.MyProject.Forms.frmMain.tabControl_main.SelectedTab = Global.Template.My.MyProject.Forms.frmMain.tabHome)
+                program.Run(Sub() Global.Template.My.MyProject.Forms.frmMain.tabControl_main.SelectedTab = Global.Template.My.MyProject.Forms.frmMain.tabMusic)
+                Assert.True(CBool(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.btnMusic_save_one.Enabled)))
+                Select_row(program, u & "sub\" & u)
                 Assert.Equal(v & "c, (The Album) Third Song", Save_one(program, Nothing))
 
                 Dim saved = Path.Combine(Music_folder, "Music", v & "c", "The Album", v & "c, (The Album) Third Song.mp3")
                 Assert.True(File.Exists(saved), String.Join(vbLf, Directory.GetFiles(Music_folder, "*", SearchOption.AllDirectories)))
                 Assert.False(File.Exists(Path.Combine(Music_folder, u & "sub", u & "c - third song (the album).mp3")))
-                Assert.Empty(Rows(program, u))
                 Dim tag = File.ReadAllBytes(saved).Skip(1000).ToArray()
                 Assert.Equal("TAG" & Field("Third Song") & Field(v & "c") & Field("The Album"), Text.Encoding.ASCII.GetString(tag, 0, 93))
                 Assert.Equal(1128, File.ReadAllBytes(saved).Length)
+
+                Select_row(program, u & "sub\the ")
+                Assert.Equal(v & "k, The, (Lola Versus Powerman) Lola Ceo", Save_one(program, Nothing))
+                saved = Path.Combine(Music_folder, "Music", v & "k, The", "Lola Versus Powerman", v & "k, The, (Lola Versus Powerman) Lola Ceo.mp3")
+                tag = File.ReadAllBytes(saved).Skip(1000).ToArray()
+                Assert.Equal("TAG" & Field("Lola Ceo") & Field(v & "k, The"), Text.Encoding.ASCII.GetString(tag, 0, 63))
+                Assert.Empty(Rows(program, u))
             End Using
         Finally
             Clean(u)
