@@ -28,9 +28,8 @@ Partial Public Class frmMain
 
             sURI = "www.google.co.nz/search?q=" & tGoogle
 
-            ' Mono 6.8 never hands an address on to the desktop's opener (its ShellExecute ends
-            ' before it starts xdg-open), so on Unix xdg-open is started by name.
-            If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", """" & sURI & """") Else Process.Start(sURI)
+            ' Opened as the hyperlinks are, which also serves Mono.
+            Link_clicked(sURI)
 
         End If
 
