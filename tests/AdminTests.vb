@@ -1,10 +1,6 @@
 Imports Xunit
 
 Public Class AdminTests
-    Private Shared Function Main() As Global.Template.frmMain
-        Return Global.Template.My.MyProject.Forms.frmMain
-    End Function
-
     ''' <summary>Help > Administrator login..., then the user name and password typed and each box
     ''' left (LostFocus enables Okay); gives whether Okay was enabled, then clicks it when it was.</summary>
     Private Shared Function Log_in(program As Driver, user_name As String, password As String) As Boolean

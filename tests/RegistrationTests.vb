@@ -3,10 +3,6 @@ Imports System.Windows.Forms
 Imports Xunit
 
 Public Class RegistrationTests
-    Private Shared Function Main() As Global.Template.frmMain
-        Return Global.Template.My.MyProject.Forms.frmMain
-    End Function
-
     Private Shared Function Status(program As Driver) As String
         Return CStr(program.Eval(Function() Main().ToolStripStatusLabel1.Text))
     End Function

@@ -3,10 +3,6 @@ Imports System.Windows.Forms
 Imports Xunit
 
 Public Class SettingsTests
-    Private Shared Function Main() As Global.Template.frmMain
-        Return Global.Template.My.MyProject.Forms.frmMain
-    End Function
-
     ''' <summary>What a window manager does when the user minimises the window (sets
     ''' _NET_WM_STATE_HIDDEN on it) or restores it (removes it): there is none under Xvfb.</summary>
     Private Shared Sub Window_manager_minimise(program As Driver, minimised As Boolean)

@@ -3,6 +3,11 @@ Imports Xunit
 
 ''' <summary>What tests of every job share: a new user's start, and reading the memory and the mail.</summary>
 Public Module Started
+    ''' <summary>The program's main window.</summary>
+    Public Function Main() As Global.Template.frmMain
+        Return Global.Template.My.MyProject.Forms.frmMain
+    End Function
+
     ''' <summary>Starts the program on the machine's fresh profile as a new user: the start asks for
     ''' the email address, the user types it and clicks Okay, and the start goes on to its end.</summary>
     Public Function Start_new_user(machine As Machine, Optional email As String = Nothing) As Driver
