@@ -62,9 +62,10 @@ L0:     End With 'uLocals
         Else
             uLocals.Status = "Completion"
         End If
-        ' This test runs after the Failed checks above. When uOp.Event_ is set, uError.Number is 0
-        ' and the app is not terminating, Success ends True_ whatever Status or Error_count say.
-        If uOp.Event_ <> "" And uError.Number = 0 And uApp.Terminating = 0 Then
+        ' This test runs after the Failed checks above. When uOp.Event_ is set, uError.Number is 0,
+        ' the app is not terminating and no failure or error count was recorded, Success ends True_.
+        If uOp.Event_ <> "" And uError.Number = 0 And uApp.Terminating = 0 _
+                And uLocals.Error_count = 0 And uLocals.Status <> "Failed" And uLocals.Status <> "Cancelled" Then
             uLocals.Success = udtBoolean_extended.True_
         End If
         Log_write(uLocals, 0, False)
@@ -440,15 +441,18 @@ L0:         '--------------------------------------------
             uOp.Success = False
             uMemory.Cmd_str = "SELECT [Date] FROM " & _
                     uMemory.Table_name & " WHERE [Date]=Format(#" & Today & "#, ""yyyy.mm.dd"")"
+            Database_general(uMemory)
             If uOp.Success = False Then
                 uOp.Success = False
                 uMemory.Cmd_str = "SELECT [Date] FROM " & _
                         uMemory.Table_name & " WHERE [Date]=Format(#" & DateValue(Today) & "#, """ & uMachine.Date_format & """)"
+                Database_general(uMemory)
             End If
         End If
         If uOp.Success Then
+            Dim Date_format_before As String = uMachine.Date_format
             Date_detect_system_format(True)
-            If uMachine.Date_format <> "" Then
+            If uMachine.Date_format <> "" And uMachine.Date_format <> Date_format_before Then
                 Test_sql_date_format()
             End If
         Else
@@ -731,7 +735,7 @@ L0:         '--------------------------------------------
 
                 uSearch.Keyword = "Currency_ISO_code"
                 If Not IsDBNull(uMemory.Dataset.Tables(uMemory.Table_name).Rows(0).Item(uSearch.Keyword)) Then
-                    tCurrencySymbol = uMemory.Dataset.Tables(uMemory.Table_name).Rows(0).Item(uSearch.Keyword)
+                    tISOCurrencySymbol = uMemory.Dataset.Tables(uMemory.Table_name).Rows(0).Item(uSearch.Keyword)
                 End If
 
                 uSearch.Keyword = "Telephone_code"
