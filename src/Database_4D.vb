@@ -12,8 +12,9 @@ Private Sub Sql_conditioning_4D(ByRef tDb As udtDatabase_4D)
       Dim [sTop] As String
       Dim iTop As Integer
       [sTop] = Mid(tDb.Cmd_str, InStr(1, tDb.Cmd_str, " TOP "))
+      If InStr(6, [sTop], " ") > 0 Then [sTop] = Left([sTop], InStr(6, [sTop], " ") - 1)
       tDb.Cmd_str = Replace(tDb.Cmd_str, [sTop], "", 1)
-      iTop = Val(Trim(Replace(tDb.Cmd_str, " TOP ", "", 1)))
+      iTop = Val(Trim(Replace([sTop], " TOP ", "", 1)))
       tDb.Cmd_str = tDb.Cmd_str & " LIMIT "
       tDb.Cmd_str = tDb.Cmd_str & " " & Str(iTop)
    End If
