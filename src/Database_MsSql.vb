@@ -115,10 +115,10 @@ Exit_:
             Stop
         End If
 
-        ' Replace matches case exactly, and also inside longer words. For example, "Singles" would
-        ' become "Ints".
+        ' The Autoincrement replacement matches case exactly, and also inside longer words.
+        ' Single becomes Real only as a whole word outside quoted literals and bracketed names.
         tDb.Cmd_str = Replace(tDb.Cmd_str, "Autoincrement", "Int IDENTITY(1,1)")
-        tDb.Cmd_str = Replace(tDb.Cmd_str, "Single", "Int")
+        tDb.Cmd_str = System.Text.RegularExpressions.Regex.Replace(tDb.Cmd_str, "('[^']*'|\[[^\]]*\])|\bSingle\b", Function(m) If(m.Groups(1).Success, m.Value, "Real"))
 
 Exit_:
     End Sub
