@@ -47,7 +47,7 @@ Module Database_MySql
 
                 Case Else
                     ' Every statement type takes both replacements, which are case-sensitive.
-                    tDb.Cmd_str = Replace(tDb.Cmd_str, "ALTER TABLE", "MODIFY COLUMN")
+                    tDb.Cmd_str = Replace(tDb.Cmd_str, "ALTER COLUMN", "MODIFY COLUMN")
                     tDb.Cmd_str = Replace(tDb.Cmd_str, "Autoincrement", "Auto_increment")
             End Select
 
