@@ -5,6 +5,9 @@ Module Database_SqLite
 
     Public Const cDatabase_common_SqLite_version As Date = #5/2/2021# ' SQLite Data version.
 
+    ' Field names added by the last all-fields upgrade, each followed by ", ".
+    Private Upgrade_fields_added As String = ""
+
 
 #Region "Memory"
 
@@ -142,11 +145,12 @@ Module Database_SqLite
             Database_create_SqLite(tDb) : uOp.Subr = uL.Subr
         End If
 
-        tDb.Conn = New SQLiteConnection
+        tDb.Conn = New SQLiteConnection(tDb.Conn_str)
         tDb.Cmd = New SQLiteCommand
         '	Assign this connection to the command object.
         tDb.Cmd.Connection = tDb.Conn
         tDb.Cmd.CommandType = CommandType.Text
+        tDb.Success = (tDb.Database <> "")
 
 
     End Sub
@@ -411,7 +415,7 @@ Error_handler:
 
 
             If running_var = "" Then
-                Database_upgrade_insert_SqLite(tDb, tTable_def) : us.Keyword = Left(us.Keyword, Len(us.Keyword) - 2)
+                Database_upgrade_insert_SqLite(tDb, tTable_def) : us.Keyword = Upgrade_fields_added : If Len(us.Keyword) >= 2 Then us.Keyword = Left(us.Keyword, Len(us.Keyword) - 2)
                 uL.Action = "Fields added to " & tTable_def.Table & " table; " & Trim(us.Keyword)
             Else
                 Database_upgrade_insert_SqLite(tDb, tTable_def, running_var)
@@ -736,10 +740,12 @@ Error_handler:
                 Database_general_SqLite(tDb) : uOp.Subr = uL.Subr
                 If tDb.Success Then us.Keyword &= tTable_var.Name_(lTable_var) & ", "
             Next ' lTable_var.
+            Upgrade_fields_added = us.Keyword
         Else
             Field_type = ""
             ' tField must match an entry of Name_ exactly. Otherwise IndexOf returns -1 and the
-            ' lookup raises.
+            ' upgrade fails without a lookup.
+            If Array.IndexOf(tTable_var.Name_, tField) < 0 Then uOp.Subr = "" : uOp.Success = False : Exit Sub
             Field_type = tTable_var.Type_(Array.IndexOf(tTable_var.Name_, tField))
             Database_upgrade_insert_one_SqLite(tDb, tField, Field_type) : uOp.Subr = uL.Subr
         End If ' tField = "".
@@ -1184,13 +1190,22 @@ Error_handler:
         End If
 
         ' Only the "True," and "=True" forms (and the same for False) become 1 and 0. The
-        ' replacement covers the whole command, string literals included.
-        If InStr(tDb.Cmd_str, "True,") > 0 Then tDb.Cmd_str = Replace(tDb.Cmd_str, "True,", "1,")
-        If InStr(tDb.Cmd_str, "=True") > 0 Then tDb.Cmd_str = Replace(tDb.Cmd_str, "=True", "=1")
-        If InStr(tDb.Cmd_str, "False,") > 0 Then tDb.Cmd_str = Replace(tDb.Cmd_str, "False,", "0,")
-        If InStr(tDb.Cmd_str, "=False") > 0 Then tDb.Cmd_str = Replace(tDb.Cmd_str, "=False", "=0")
+        ' replacement skips text inside single-quoted string literals.
+        If InStr(tDb.Cmd_str, "True,") > 0 Then tDb.Cmd_str = Replace_outside_literals(tDb.Cmd_str, "True,", "1,")
+        If InStr(tDb.Cmd_str, "=True") > 0 Then tDb.Cmd_str = Replace_outside_literals(tDb.Cmd_str, "=True", "=1")
+        If InStr(tDb.Cmd_str, "False,") > 0 Then tDb.Cmd_str = Replace_outside_literals(tDb.Cmd_str, "False,", "0,")
+        If InStr(tDb.Cmd_str, "=False") > 0 Then tDb.Cmd_str = Replace_outside_literals(tDb.Cmd_str, "=False", "=0")
 
     End Sub
+
+    Private Function Replace_outside_literals(tText As String, tFind As String, tNew As String) As String
+        ' Even parts lie outside single-quoted literals; a doubled quote keeps the parity.
+        Dim Parts() As String = Split(tText, "'")
+        For lPart As Integer = 0 To Parts.Length - 1 Step 2
+            Parts(lPart) = Parts(lPart).Replace(tFind, tNew)
+        Next
+        Return Join(Parts, "'")
+    End Function
 
     Public Sub Database_error_handler_SqLite(ByRef tAction As String, ByRef tDb As udtDatabase_SqLite)
         Dim uL As udtLocals
@@ -1244,6 +1259,7 @@ Error_handler:
                     Stop
                     Error_display(uL)
                 End If
+                If uL.Action = "Upgrade" Then tAction = uL.Action
 
             Case Else
                 Stop
