@@ -8,11 +8,14 @@ Public Sub Database_Adodb_test()
 
    ' The password clause is added only when Password is non-empty, so unprotected files get no Jet
    ' password key.
-   Db.Conn_str = "Microsoft.ACE.OLEDB.12.0;Data Source=" & Db.Database
+   Db.Conn_str = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & Db.Database
    If Db.Password <> "" _
    Then _
    Db.Conn_str = Db.Conn_str & ";Jet OLEDB:Database Password=" & Db.Password
+   Db.Connection = New ADODB.Connection
    Db.Connection.ConnectionString = Db.Conn_str
+   Db.Connection.Open()
+   Db.Recordset = New ADODB.Recordset
    With Db.Recordset
       .CursorLocation = ADODB.CursorLocationEnum.adUseClient
       .CursorType = ADODB.CursorTypeEnum.adOpenDynamic
@@ -25,7 +28,7 @@ Public Sub Database_Adodb_test()
    ' test; On Error GoTo 0 below restores normal handling.
    On Error Resume Next
    ' Only the current row, the first one after Open, is checked.
-   If IsDBNull(Db.Recordset("Start_Date")) _
+   If IsDBNull(Db.Recordset.Fields("Start_Date").Value) _
    Then _
    MsgBox("Not found.") _
    Else _
@@ -87,6 +90,7 @@ On Error GoTo ErrorHandler
 ' A successful run reaches here with Err.Number 0 and exits; while the application is terminating,
 ' errors are not reported either.
 ErrorHandler_Exit:
+   Close_adodb(Db.Recordset, Db.Connection)
    If Err.Number = 0 Or uApp.Terminating <> udtBoolean_extended.False_ Then Exit Sub
 ErrorHandler:
    Debugger.Break()
@@ -117,17 +121,18 @@ ErrorHandler:
          End Select
       End If
    End With
+   Close_adodb(Db.Recordset, Db.Connection)
    uOp.Subr = ""
 End Sub
 
 Private Sub Load_sql_Mdb(ByVal sPath As String, ByVal sTable As String)
    Debugger.Break()
    Dim udtLoc As udtLocals = Nothing
+   Dim Conn As System.Data.OleDb.OleDbConnection = Nothing
+   Dim dataReader As System.Data.OleDb.OleDbDataReader = Nothing
    Try
       Dim iLoop As Integer
-      Dim Conn As System.Data.OleDb.OleDbConnection
       Dim Cmd As System.Data.OleDb.OleDbCommand = Nothing
-      Dim dataReader As System.Data.OleDb.OleDbDataReader = Nothing
       Dim SQLstr As String
 
       ' Loop through rows.
@@ -149,11 +154,12 @@ Private Sub Load_sql_Mdb(ByVal sPath As String, ByVal sTable As String)
             ' Each row gets a new array sized to the field count, dropped at the next Read.
             Dim row_Renamed(0 To dataReader.FieldCount - 1) As String
             For iLoop = 0 To dataReader.FieldCount - 1
-               row_Renamed(iLoop) = dataReader.GetValue(iLoop)
+               row_Renamed(iLoop) = If(dataReader.IsDBNull(iLoop), Nothing, CStr(dataReader.GetValue(iLoop)))
             Next
             iLoop += 1
          Loop
       End If
+      If dataReader IsNot Nothing Then dataReader.Close()
       dataReader = Nothing
       Cmd = Nothing
    Catch ex As Exception
@@ -162,6 +168,9 @@ Private Sub Load_sql_Mdb(ByVal sPath As String, ByVal sTable As String)
       udtLoc.Error_description = ex.Message
       udtLoc.Error_count += 1
       udtLoc.Success = udtBoolean_extended.False_
+   Finally
+      If dataReader IsNot Nothing Then dataReader.Close()
+      If Conn IsNot Nothing Then Conn.Dispose()
    End Try
 End Sub
 
@@ -173,23 +182,31 @@ Public Sub List_Access_tables_Adodb_does_not_work(ByVal strDBPath)
    cn = New ADODB.Connection()
    cn.Provider = "Microsoft.Jet.OLEDB.4.0"
    cn.Open(strDBPath)
+   Try
    ' adSchemaTables returns one row per catalog object; views are skipped but system tables are
    ' not.
    rs = cn.OpenSchema(ADODB.SchemaEnum.adSchemaTables)
    With rs
       Do Until .EOF
-         If .Fields("TABLE_TYPE").ToString <> "VIEW" _
+         If .Fields("TABLE_TYPE").Value.ToString <> "VIEW" _
          Then
             'True tables only
-            Debug.Print(.Fields("TABLE_NAME").ToString)
-            Debug.Print(.Fields("TABLE_TYPE").ToString)
-            udtLoc.Msg = .Fields("TABLE_NAME").ToString
-            udtLoc.Msg = .Fields("TABLE_TYPE").ToString
+            Debug.Print(.Fields("TABLE_NAME").Value.ToString)
+            Debug.Print(.Fields("TABLE_TYPE").Value.ToString)
+            udtLoc.Msg = .Fields("TABLE_NAME").Value.ToString
+            udtLoc.Msg = .Fields("TABLE_TYPE").Value.ToString
          End If
          .MoveNext()
       Loop
    End With
-   cn.Close()
+   Finally
+      Close_adodb(rs, cn)
+   End Try
    cn = Nothing
+End Sub
+
+Private Sub Close_adodb(ByVal Rs As ADODB.Recordset, ByVal Cn As ADODB.Connection)
+   If Rs IsNot Nothing AndAlso Rs.State <> ADODB.ObjectStateEnum.adStateClosed Then Rs.Close()
+   If Cn IsNot Nothing AndAlso Cn.State <> ADODB.ObjectStateEnum.adStateClosed Then Cn.Close()
 End Sub
 End Module

@@ -40,6 +40,11 @@ Namespace Global.ADODB
         adSchemaTables = 20
     End Enum
 
+    Public Enum ObjectStateEnum
+        adStateClosed = 0
+        adStateOpen = 1
+    End Enum
+
     ''' <summary>
     ''' An ADO connection, held as an OleDbConnection. Open takes a full connection string, or
     ''' "Data Source=…" with Provider set apart, or a bare file path.
@@ -54,7 +59,7 @@ Namespace Global.ADODB
         Public Property IsolationLevel As IsolationLevelEnum = IsolationLevelEnum.adXactReadCommitted
         Public Property Mode As ConnectModeEnum
 
-        Public Sub Open(ByVal ConnectionString As String)
+        Public Sub Open(Optional ByVal ConnectionString As String = "")
             If ConnectionString <> "" Then Me.ConnectionString = ConnectionString
             Dim tText = Me.ConnectionString
             If tText.IndexOf("="c) < 0 Then tText = "Data Source=" & tText
@@ -80,6 +85,12 @@ Namespace Global.ADODB
                 mConnection = Nothing
             End If
         End Sub
+
+        Public ReadOnly Property State As ObjectStateEnum
+            Get
+                Return If(mConnection Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
+            End Get
+        End Property
 
         Friend ReadOnly Property Ole_connection As OleDbConnection
             Get
@@ -132,6 +143,12 @@ Namespace Global.ADODB
         Public Sub Close()
             mTable = Nothing
         End Sub
+
+        Public ReadOnly Property State As ObjectStateEnum
+            Get
+                Return If(mTable Is Nothing, ObjectStateEnum.adStateClosed, ObjectStateEnum.adStateOpen)
+            End Get
+        End Property
 
         Public ReadOnly Property EOF As Boolean
             Get

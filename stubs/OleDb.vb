@@ -285,6 +285,14 @@ Namespace Global.System.Data.OleDb
             If mRow < 0 OrElse mRow >= mResult.Rows.Count Then Throw New InvalidOperationException("No data exists for the row/column.")
             Return mResult.Rows(mRow)(ordinal)
         End Function
+
+        Public Function IsDBNull(ByVal ordinal As Integer) As Boolean
+            Return TypeOf GetValue(ordinal) Is DBNull
+        End Function
+
+        ''' <summary>The rows are read in full when the reader is made, so there is nothing to release.</summary>
+        Public Sub Close()
+        End Sub
     End Class
 
     ''' <summary>
