@@ -52,6 +52,9 @@ ErrorHandler:
          End If
    End With
 exit_here:
+   If Db.Conn IsNot Nothing AndAlso Db.Conn.State <> 0 _
+   Then _
+   Db.Conn.Close()
    If uOp.Called_from = uOp.Subr _
    Then _
    uOp.Called_from = ""
