@@ -88,7 +88,7 @@ Action_start:
             If Msg = "" Then
                 Call Database_upgrade_insert(tDb, tTable_def)
 
-                Search.Keyword = Left$(Search.Keyword, Len(Search.Keyword) - 2)
+                If Len(Search.Keyword) >= 2 Then Search.Keyword = Left$(Search.Keyword, Len(Search.Keyword) - 2)
 
                 'Show the updated table
                 Locals.Action = "Fields added to " & tTable_def.Table & " table; " & Trim$(Search.Keyword)
@@ -405,7 +405,8 @@ Main_start:
         Next
 
         Locals.Action = "Sql build delete"
-        ' Removes every row whose test field is 'Test', not only the one just inserted.
+        ' Matches every row whose test field is 'Test'. Both statements run in a transaction that
+        ' is rolled back, so no stored row is changed.
         Substr1 = "DELETE FROM " & tDb.Table_name & " WHERE " & tTest_field & "="
         If uApp.Debug = True Then Locals.Msg = tTest_field.GetTypeCode
         Select Case Field
@@ -424,18 +425,25 @@ Main_start:
         ' Opened here if needed and closed after both statements.
         If tDb.Conn.State <> ConnectionState.Open Then tDb.Conn.Open()
 
-        Locals.Action = "Check " & tDb.Table_name
-        tDb.Cmd_str = SqlStr
-        tDb.Cmd.CommandText = tDb.Cmd_str
-        ' If this INSERT fails, the DELETE and Close below do not run.
-        tDb.Cmd.ExecuteNonQuery()
-        tDb.Success = True
-        frmMain.txtDiagnostic_result_append("All fields exist." & vbNewLine)
+        Dim Test_transaction As OleDbTransaction = tDb.Conn.BeginTransaction()
+        tDb.Cmd.Transaction = Test_transaction
+        Try
+            Locals.Action = "Check " & tDb.Table_name
+            tDb.Cmd_str = SqlStr
+            tDb.Cmd.CommandText = tDb.Cmd_str
+            ' If this INSERT fails, the DELETE and Close below do not run.
+            tDb.Cmd.ExecuteNonQuery()
+            tDb.Success = True
+            frmMain.txtDiagnostic_result_append("All fields exist." & vbNewLine)
 
-        tDb.Cmd_str = Substr1
-        tDb.Cmd.CommandText = tDb.Cmd_str
-        tDb.Cmd.ExecuteNonQuery()
-        tDb.Success = True
+            tDb.Cmd_str = Substr1
+            tDb.Cmd.CommandText = tDb.Cmd_str
+            tDb.Cmd.ExecuteNonQuery()
+            tDb.Success = True
+        Finally
+            Test_transaction.Rollback()
+            tDb.Cmd.Transaction = Nothing
+        End Try
 
         tDb.Conn.Close()
 
@@ -521,6 +529,12 @@ Exit_sub:
             Dim TypeStr As String = ""
             ' tField must match an entry of Name_ exactly, and Name_ and Type_ must be parallel
             ' arrays. A name that is not found gives an index of -1.
+            If Array.IndexOf(tTable_var.Name_, tField) < 0 Then
+                Locals.Error_count += 1
+                Locals.Status = "Failed"
+                Locals.Success = udtBoolean_extended.False_
+                GoTo Exit_sub
+            End If
             TypeStr = tTable_var.Type_(Array.IndexOf(tTable_var.Name_, tField))
             Call Database_upgrade_insert_one(tDb, tField, TypeStr)
             If uOp.Event_ = "" Or uOp.Success = False Or uError.Number <> 0 Or uApp.Terminating > 0 Then

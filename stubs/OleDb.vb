@@ -102,6 +102,12 @@ Namespace Global.System.Data.OleDb
             Close()
         End Sub
 
+        ''' <summary>A transaction on the open SQLite connection, which its commands then run inside.</summary>
+        Public Function BeginTransaction() As OleDbTransaction
+            If State <> ConnectionState.Open Then Throw New InvalidOperationException("BeginTransaction requires an open and available Connection. The connection's current state is closed.")
+            Return New OleDbTransaction(mSqlite.BeginTransaction())
+        End Function
+
         ''' <summary>The open SQLite connection; Nothing while closed.</summary>
         Friend ReadOnly Property Sqlite As SqliteConnection
             Get
@@ -141,6 +147,8 @@ Namespace Global.System.Data.OleDb
 
         Public Property Connection As OleDbConnection
 
+        Public Property Transaction As OleDbTransaction
+
         Public ReadOnly Property Parameters As OleDbParameterCollection
             Get
                 Return mParameters
@@ -169,6 +177,19 @@ Namespace Global.System.Data.OleDb
             If Connection.State <> ConnectionState.Open Then Throw New InvalidOperationException(tMember & " requires an open and available Connection. The connection's current state is closed.")
             Return Connection
         End Function
+    End Class
+
+    Public NotInheritable Class OleDbTransaction
+
+        Private ReadOnly mSqlite As SqliteTransaction
+
+        Friend Sub New(ByVal tSqlite As SqliteTransaction)
+            mSqlite = tSqlite
+        End Sub
+
+        Public Sub Rollback()
+            mSqlite.Rollback()
+        End Sub
     End Class
 
     Public NotInheritable Class OleDbParameter

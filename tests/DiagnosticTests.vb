@@ -99,7 +99,9 @@ Public Class DiagnosticTests
             Dim email = "repair" & Guid.NewGuid().ToString("N").Substring(0, 8) & "@example.com"
             Dim program = Start_new_user(machine, email)
             Sql(machine, "ALTER TABLE Preference DROP COLUMN Memory_check_completed_date")
+            Sql(machine, "INSERT INTO Template_log ([User], Subr, Action) VALUES ('Test', 'Kept', 'Kept.')")
             Dim result = Click(program, "btnDiagnostic_check_memory_structure")
+            Assert.Single(Memory(machine, "SELECT Id FROM Template_log WHERE Subr='Kept'")) ' a user's row that holds the test value stays
             Assert.Contains("Checking table Preference... Table Preference exists. Check all fields... Adding fields to Preference... Added field 'Memory_check_completed_date'. Check all fields... All fields exist.", result)
             Assert.EndsWith("Diagnostic check memory structure check completion." & vbCrLf, result)
             Assert.Equal(Today_label, Label(program, "lblDiagnostic_memory_check"))
