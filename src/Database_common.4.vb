@@ -111,6 +111,11 @@ Partial Module Database_common
 
                             End If
 
+                        Else
+
+                            uOp.Diagnostics.All_tables_in_progress = False
+                            uOp.Diagnostics.All_tables_done = True
+
                         End If
 
                     End If
@@ -196,6 +201,7 @@ Exit_:
             Or uError.Number <> 0 Then
             Stop
             lLocals.Status = "Failed"
+            lLocals.Success = udtBoolean_extended.False_
         Else : lLocals.Success = udtBoolean_extended.True_
             ' tUpgraded is set on any successful rename, even when there were no rows to copy.
             tUpgraded = True
@@ -444,6 +450,7 @@ Exit_:
                               ByRef tUpgraded As Boolean)
 
         Dim lLocals As New udtLocals
+        Dim lHas_rows As Boolean
 
         lLocals = Nothing
 
@@ -479,9 +486,9 @@ Exit_:
         ' Cleared before each statement so the next check sees only that statement's outcome.
         uOp.Success = False
 
-        ' The add and copy run only when the select returned rows. The drop below runs either way,
-        ' so on a table with no rows only the old column is dropped.
-        If uMemory.Rows_affected > 0 Then
+        ' The add always runs; the copy runs only when the select returned rows. The drop below
+        ' runs either way, after the new column exists.
+        lHas_rows = uMemory.Rows_affected > 0
 
             lLocals.Action = "Create the new field, " & tField_name_new
             lLocals.Success = udtBoolean_extended.False_
@@ -503,6 +510,7 @@ Exit_:
             End If
             uOp.Success = False
 
+        If lHas_rows Then
             lLocals.Action = "Copy all data from " & tField_name_old & " to " & tField_name_new
             ' tUpgraded is set before the copy runs, so it stays True even if the copy fails.
             tUpgraded = True
