@@ -458,7 +458,11 @@ Error_handler:
 
         ' Exactly one row must change. Zero rows, or several rows with the same App_name, both end
         ' as Failed.
-        If uDb.Upgrade_table = "" And uDb.Rows_affected = 1 Then uDb.Success = True Else Stop : uLoc.Error_count += 1 : uLoc.Status = "Failed" : uLoc.Success = udtBoolean_extended.False_ : GoTo Exit_sub
+        If uDb.Upgrade_table = "" And uDb.Rows_affected = 1 Then
+            uDb.Success = True
+        ElseIf uDb.Upgrade_table = "" Then
+            Stop : uLoc.Error_count += 1 : uLoc.Status = "Failed" : uLoc.Success = udtBoolean_extended.False_ : GoTo Exit_sub
+        End If
 
         uFile.Open_file = ""
 
