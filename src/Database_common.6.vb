@@ -206,7 +206,7 @@ Partial Module Database_common
 
             For i = 2 To tTable_definition.Length
                 If tTable_definition.Value(i) <> Nothing Then
-                    If i > 2 And i <= tTable_definition.Length Then tDb.Cmd_str = tDb.Cmd_str & ", "
+                    If Not tDb.Cmd_str.EndsWith(" (") Then tDb.Cmd_str = tDb.Cmd_str & ", "
 
                     tDb.Cmd_str = tDb.Cmd_str & tTable_definition.Name_(i)
                 End If
@@ -219,7 +219,7 @@ Partial Module Database_common
             '*************************************************************************************************
             For i = 2 To tTable_definition.Length
                 If tTable_definition.Value(i) <> Nothing Then
-                    If i > 2 And i <= tTable_definition.Length Then tDb.Cmd_str = tDb.Cmd_str & ", " & vbCrLf
+                    If Not tDb.Cmd_str.EndsWith("VALUES (" & vbCrLf) Then tDb.Cmd_str = tDb.Cmd_str & ", " & vbCrLf
 
                     If IsNumeric(tTable_definition.Value(i)) Or tTable_definition.Value(i).GetType Is GetType(Boolean) Then
                         tDb.Cmd_str = tDb.Cmd_str & tTable_definition.Value(i)
@@ -320,6 +320,7 @@ Partial Module Database_common
                         If tTable_definition.Condition_operator(ii) = vbNullString Or
                            tTable_definition.Condition_value(ii) = vbNullString Then
                         Else
+                            If Column_written = True Then tDb.Cmd_str = tDb.Cmd_str & "AND "
                             If IsNumeric(tTable_definition.Condition_value(ii)) Or tTable_definition.Condition_value(ii).GetType Is GetType(Boolean) Then
                                 tDb.Cmd_str = tDb.Cmd_str & tTable_definition.Name_(ii) & tTable_definition.Condition_operator(ii) & tTable_definition.Condition_value(ii) & vbCrLf
                             Else
@@ -345,7 +346,7 @@ Partial Module Database_common
                     uOp.Success = False
                 End If
 
-                uOp.Success = False
+                If Local_.Status <> "Failed" Then Local_.Success = udtBoolean_extended.True_
             End If
         End If
         '************************************
@@ -368,6 +369,7 @@ Partial Module Database_common
 
         Dim Column_written As Boolean = False
         Dim i, ii, iii As Integer
+        Dim Where_written As Boolean = False
         Dim Local_ As udtLocals = Nothing
 
         '************************************
@@ -394,7 +396,7 @@ Partial Module Database_common
             '* Single entries or one array at a time.
             For i = 2 To tTable_definition.Length
                 If tTable_definition.Value(i) <> Nothing Then
-                    If i > 2 And i < tTable_definition.Length Or Column_written = True Then tDb.Cmd_str = tDb.Cmd_str & ", " & vbCrLf
+                    If Column_written = True Then tDb.Cmd_str = tDb.Cmd_str & ", " & vbCrLf
 
                     tDb.Cmd_str = tDb.Cmd_str & tTable_definition.Name_(i) & "="
 
@@ -417,6 +419,7 @@ Partial Module Database_common
                     '* Final where condition
                     tDb.Cmd_str = tDb.Cmd_str & vbCrLf
                     tDb.Cmd_str = tDb.Cmd_str & "WHERE " & tCondition_field & tCondition_operator
+                    Where_written = True
 
                     '* Finally add parameters
                     If IsNumeric(tCondition_value) Then
@@ -432,12 +435,13 @@ Partial Module Database_common
                     If tTable_definition.Condition_operator(ii) <> vbNullString Then
                         '* Start update element
                         tDb.Cmd_str = tDb.Cmd_str & vbCrLf
-                        tDb.Cmd_str = tDb.Cmd_str & "WHERE "
+                        If Where_written = False Then tDb.Cmd_str = tDb.Cmd_str & "WHERE "
 
                         '* Multiple queries. Manually add sequential 'add where' "AND Parent=Name"
                         For iii = 2 To tTable_definition.Length
                             '* Check if an operator exists
                             If tTable_definition.Condition_operator(iii) <> vbNullString Then
+                                If Where_written = True Then tDb.Cmd_str = tDb.Cmd_str & "AND " Else Where_written = True
 
                                 '* Single 'add where' 'WHERE Name=Value'
                                 If tTable_definition.Condition_value(iii) = vbNullString Then
@@ -609,6 +613,8 @@ UpdateDone:
                 Local_.Error_count += 1 '+1 Error
                 Local_.Status = "Failed"
                 uOp.Success = False
+            Else
+                Local_.Success = udtBoolean_extended.True_
             End If
         End If
 
@@ -637,7 +643,7 @@ UpdateDone:
         If uApp.Debug Then Local_.Msg = System.Globalization.CultureInfo.CurrentUICulture.DateTimeFormat.ShortDatePattern
         If uApp.Debug Then Local_.Msg = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern
 
-        tDate_str = CStr(DateValue(tDate))
+        tDate_str = tDate.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
 
         tDate_str = Replace(tDate_str, ".", "-")
         tDate_str = Replace(tDate_str, "/", "-")
