@@ -544,7 +544,7 @@ Error_handler:
                 Infinite_loop(tLocals)
             End If
 
-            If tLocals.Action = "Fill" Or Left(tLocals.Action, 6) = "INSERT INTO" Or Left(tLocals.Action, 6) = "UPDATE" Then
+            If tLocals.Action = "Fill" Or Left(tLocals.Action, 11) = "INSERT INTO" Or Left(tLocals.Action, 6) = "UPDATE" Then
                 tLocals.Action = ""
             End If
 
@@ -612,8 +612,11 @@ Error_end:
             tDb.Conn.Open()
         End If
 
-        Database_general_micro_execute = tDb.Cmd.ExecuteScalar
-        tDb.Conn.Close()
+        Try
+            Database_general_micro_execute = tDb.Cmd.ExecuteScalar
+        Finally
+            tDb.Conn.Close()
+        End Try
 
         ' Both texts are cleared so the comparison at the start of the next call begins from
         ' empty.
