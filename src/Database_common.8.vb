@@ -12,11 +12,10 @@ Partial Module Database_common
 
         Blank = 0
 
-        ' INSERT, CREATE and ALTER are found anywhere in the lower-cased command text and
-        ' overwrite tStatement. SELECT, UPDATE, DELETE and PROCEDURE are taken only from the
-        ' caller's tStatement. Because INSERT is tested first, it wins over anything the caller
-        ' passed.
-        If InStr(LCase(tDb.Cmd_str), "insert") > 0 Then
+        ' Every statement is taken from the caller's tStatement, the command's first word, so a
+        ' value such as 'Preference insert first' in a SELECT does not make it an INSERT. INSERT,
+        ' CREATE and ALTER then overwrite tStatement with their longer forms.
+        If UCase(tStatement) = "INSERT" Then
             tStatement = "INSERT INTO"
             Blank = InStr(tDb.Cmd_str, "INTO", CompareMethod.Text)
             ' Worked example: "INSERT INTO [Users] (Id) VALUES (1)" finds INTO at 8, so Mid keeps
@@ -30,7 +29,7 @@ Partial Module Database_common
             tTable_name = Mid(tDb.Cmd_str, Blank)
             tTable_name = Replace(tTable_name, "from ", "")
             tTable_name = Replace(tTable_name, "FROM ", "")
-        ElseIf InStr(LCase(tDb.Cmd_str), "create") > 0 Then
+        ElseIf UCase(tStatement) = "CREATE" Then
             tStatement = "CREATE"
             Blank = InStr(tDb.Cmd_str, "CREATE TABLE", CompareMethod.Text)
             tTable_name = Mid(tDb.Cmd_str, Blank)
@@ -46,7 +45,7 @@ Partial Module Database_common
             tTable_name = Mid(tDb.Cmd_str, Blank)
             tTable_name = Replace(tTable_name, "delete from ", "")
             tTable_name = Replace(tTable_name, "DELETE FROM ", "")
-        ElseIf InStr(LCase(tDb.Cmd_str), "alter") > 0 Then
+        ElseIf UCase(tStatement) = "ALTER" Then
             tStatement = "ALTER TABLE"
             Blank = InStr(tDb.Cmd_str, "ALTER TABLE", CompareMethod.Text)
             tTable_name = Mid(tDb.Cmd_str, Blank)
@@ -101,6 +100,7 @@ Partial Module Database_common
                 tDb.Table_name = tTable_name
             Else
                 Database_general_detect_table_fn = True
+                uLocals.Success = udtBoolean_extended.True_
             End If
         End If
 

@@ -53,4 +53,17 @@ Public Class MemoryQueryTests
             Assert.Contains("Errors caught by the message loop: 0", program.Report())
         End Using
     End Sub
+
+    ' Rows kept with no sub-routine or no action are left out of the lists, and a sub-routine whose
+    ' name holds "insert" is queried like any other.
+    <Fact>
+    Public Sub Null_values_and_insert_in_a_name_are_queried()
+        Using machine As New Machine()
+            Dim program = Start_new_user(machine)
+            Memory(machine, "INSERT INTO Template_log (Subr, Action) VALUES (NULL, 'No sub-routine.'), ('No action', NULL), ('Music insert', 'Completion.')")
+            Dim shown = Query(program, {"Music insert", "Completion.", "First time", ""})
+            Assert.Equal("Records found: 1.", shown(1))
+            Assert.Contains("Errors caught by the message loop: 0", program.Report())
+        End Using
+    End Sub
 End Class
