@@ -207,9 +207,11 @@ Exit_:
         End If
 
         Sql_write(uMemory.Cmd_str)
+        uMemory.Data_adapter = New OleDb.OleDbDataAdapter(uMemory.Cmd_str, uMemory.Conn_str)
 
         ' Created only once, then reused by later calls.
         If uMemory.Dataset Is Nothing Then uMemory.Dataset = New DataSet
+        If uMemory.Dataset.Tables.Contains(tTable_name) Then uMemory.Dataset.Tables(tTable_name).Clear()
 
         uL.Action = "Dataset fill"
 
@@ -249,9 +251,9 @@ Exit_:
         uL.Subr = "Last use"
         uOp.Subr = uL.Subr
 
-        ' Today converts using the current culture. Dots become slashes so the # date literal
-        ' reads as a date.
-        strToday = Today
+        ' Today is written year first with slashes so the # date literal reads as the right
+        ' date.
+        strToday = Today.ToString("yyyy\/MM\/dd")
         strToday = Replace(strToday, ".", "/")
         uL.Action = "Sql build select"
 
