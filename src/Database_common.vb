@@ -392,7 +392,7 @@ Exit_:
     Public Sub Database_table_create(ByRef tDb As udtDatabase_oledb, ByVal tTable_def As udtMemory_Fields)
         Dim uLocals As New udtLocals
 
-        uLocals.Subr = "Create table " & tDb.Table_name
+        uLocals.Subr = "Create table " & tTable_def.Table
 
         tDb.Table_name = tTable_def.Table
 
