@@ -53,7 +53,6 @@ Module Ftp_common
             uL.Success = udtBoolean_extended.False_
         Else
             uL.Success = udtBoolean_extended.True_
-            uError.Count -= 1
         End If
 
         uL.Action = "Main start"
@@ -99,7 +98,7 @@ Next_step:
                             End If
                             Stop
                             Error_display(uL)
-                            GoTo Next_step
+                            GoTo Next_step_too
 Next_step_too:
 
                         Case 57
