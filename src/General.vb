@@ -18,10 +18,10 @@ Module General
         ' An empty number or "0" means none was supplied, so the user is asked for one.
         If tCredit_card_number = "" Or tCredit_card_number = "0" Then
             tCredit_card_number = Inputbox_LIS("Enter the credit card number.", "", frmMain.tabControl_main, udtDialogue_position.Top_left)
-            ' Only a number typed at the prompt is copied here, and the digit test below reads
-            ' this copy.
-            tCard_number_check_return = tCredit_card_number
         End If
+        ' The number, passed in or typed at the prompt, is copied here, and the digit test below
+        ' reads this copy.
+        tCard_number_check_return = tCredit_card_number
 
         ' Val reads leading digits only, so text starting with a letter counts as zero.
         If Val(tCard_number_check_return) = 0 Then
@@ -100,13 +100,12 @@ Module General
                 Case Val(Mid(tCredit_card_issuer_identification, 1, 2)) = 36 Or Val(Mid(tCredit_card_issuer_identification, 1, 2)) = 38
                     '    Diners' Club International Credit Card
                     Select Case True
-                        ' Only 14 digits go to Luhn_check; 16 digits raise run-time error -1
-                        ' through Error, and with no On Error here it passes to the caller.
+                        ' 14 or 16 digits go to Luhn_check.
                         Case Len(tCredit_card_number) = 14
                             'Check this card number with LuhnCheck function
                             Luhn_check(tCredit_card_number)
                         Case Len(tCredit_card_number) = 16
-                            Error -1
+                            Luhn_check(tCredit_card_number)
                         Case Else
                             uError.Message = "The Credit Card number entered is incomplete. It should have 14 or 16 digits."
                             tCheck_collection_return = False
@@ -160,10 +159,10 @@ Module General
                         Case Len(tCredit_card_number) = 16
                             'Check this card number with LuhnCheck function
                             Luhn_check(tCredit_card_number)
-                        ' An 18-digit number raises run-time error -1, as in the Diners' Club
+                        ' An 18-digit number also goes to Luhn_check, as in the Diners' Club
                         ' International case.
                         Case Len(tCredit_card_number) = 18
-                            Error -1
+                            Luhn_check(tCredit_card_number)
                         Case Else
                             uError.Message = "The Credit Card number entered is incomplete. It should have 16 digits."
                             tCheck_collection_return = False
