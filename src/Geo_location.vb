@@ -73,6 +73,7 @@ Module Geo_location
 
       ' Retrieve the coordinate for the current position.
       uLoc = watcher.Position.Location
+      watcher.Dispose()
 
       ' TryStart blocks for at most one second. If no fix arrives in that time, the location stays
       ' unknown.

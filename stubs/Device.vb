@@ -9,6 +9,7 @@ Namespace Global.System.Device.Location
     ''' unknown location.
     ''' </summary>
     Public Class GeoCoordinateWatcher
+        Implements IDisposable
 
         Private ReadOnly mPosition As New GeoPosition(Of GeoCoordinate)(GeoCoordinate.Unknown)
 
@@ -29,6 +30,12 @@ Namespace Global.System.Device.Location
                 Return mPosition
             End Get
         End Property
+
+        ''' <summary>
+        ''' Stops the watcher and releases the device: nothing to do here, as none was started.
+        ''' </summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
 
     End Class
 
