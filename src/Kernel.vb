@@ -469,8 +469,8 @@ Public Function Date_format_detect_fn(tInput As String, tFor_sql As Boolean, Opt
   End If
 
 
-  ' DateValue parses tInput with the current culture, so the slices taken below follow the
-  ' system's own day, month and year order.
+  ' DateValue parses tInput with the current culture; the slices below are taken from tInput
+  ' itself, at the separators found in it.
   dInput1 = DateValue(tInput)
 
   'define first substring
@@ -511,9 +511,9 @@ Public Function Date_format_detect_fn(tInput As String, tFor_sql As Boolean, Opt
     Case 2001
       Select Case sMonth
         Case 2
-          sPart1 = Left(dInput1, iPart1 - 1)
-          sMonth = Mid(dInput1, iPart1 + 1, iPart2 - iPart1 - 1)
-          sDay = Mid(dInput1, iPart2 + 1)
+          sPart1 = Left(tInput, iPart1 - 1)
+          sMonth = Mid(tInput, iPart1 + 1, iPart2 - iPart1 - 1)
+          sDay = Mid(tInput, iPart2 + 1)
           Date_format_detect_fn = sPart1 & sSeperator & sMonth & sSeperator & sDay
 
         Case 3
@@ -532,15 +532,15 @@ Public Function Date_format_detect_fn(tInput As String, tFor_sql As Boolean, Opt
         Case 1
           Stop
 
-          sPart1 = Left(dInput1, iPart1 - 1)
-          sMonth = Mid(dInput1, iPart1 + 1, iPart2 - iPart1 - 1)
-          sDay = Mid(dInput1, iPart2 + 1)
+          sPart1 = Left(tInput, iPart1 - 1)
+          sMonth = Mid(tInput, iPart1 + 1, iPart2 - iPart1 - 1)
+          sDay = Mid(tInput, iPart2 + 1)
           Date_format_detect_fn = sPart1 & sSeperator & sMonth & sSeperator & sDay
 
         Case 2
-          sPart1 = Mid(dInput1, iPart2 + 1)
-          sMonth = Mid(dInput1, iPart1 + 1, iPart2 - iPart1 - 1)
-          sDay = Left(dInput1, iPart1 - 1)
+          sPart1 = Mid(tInput, iPart2 + 1)
+          sMonth = Mid(tInput, iPart1 + 1, iPart2 - iPart1 - 1)
+          sDay = Left(tInput, iPart1 - 1)
           Date_format_detect_fn = sDay & sSeperator & sMonth & sSeperator & sPart1
 
           ' For SQL the day-first parts come back month first, so day 23, month 05 and year 2021
@@ -677,7 +677,7 @@ Public Sub Date_detect_system_format(ByRef tNext As Boolean)
   Else
     Dim sSetting As String = Globalization.CultureInfo.CurrentUICulture.DateTimeFormat.ShortDatePattern
 
-    If sSetting = "dd.mm.yyyy" Then
+    If sSetting = "dd.MM.yyyy" Then
       uMachine.Date_format = "yyyy.mm.dd"
 
     ElseIf sSetting = "dd/MM/yyyy" Then
@@ -1116,6 +1116,7 @@ Public Sub Dialogue_behaviour_testing()
   dDialogue.IsMdiContainer = False
   ' Windows Forms lets a form be added to another control's Controls only once TopLevel is False.
   dDialogue.TopLevel = False
+  dDialogue.Parent = frmMain.tabHome
   dDialogue.Visible = True
   dDialogue.Parent.Controls.Add(dDialogue)
 
