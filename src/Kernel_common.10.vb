@@ -66,7 +66,7 @@ Partial Module Kernel_common
             tError.Description = "Twenty or more uncaptured errors have been encountered."
         End If
         If tError.Description = "" And tError.Message = "" Then
-            uError.Description = "An error message was called, but the error was not specified."
+            tError.Description = "An error message was called, but the error was not specified." : uError.Description = tError.Description
         End If
         ' A message with no description is promoted to the description and then cleared, so it is
         ' not reported twice.
@@ -242,6 +242,10 @@ Error_handler:
                             End If
                         Case Else
                             Stop
+                            If tFile.Open_file <> "" Then
+                                FileClose(tFile.Free_file)
+                                tFile.Open_file = ""
+                            End If
                             Error_display(tLocals)
                     End Select
                 End If
