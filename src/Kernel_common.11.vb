@@ -37,13 +37,13 @@ Partial Module Kernel_common
         If uActive.Country = "" Then Call Country_detect(RegionInfo.CurrentRegion.DisplayName, True)
 
         If uError.Description = "" And Err().Description <> "" Then
-            tLocals.Error_description = Err().Description
+            uError.Description = Err().Description
         End If
         If uError.Number = 0 And Err().Number <> 0 Then
-            tLocals.Error_number = CDec(Err().Number)
+            uError.Number = Err().Number
         End If
         If uError.Source = "" And Err().Source <> "" Then
-            tLocals.Error_source = Err().Source
+            uError.Source = Err().Source
         End If
 
         tErrorMsg = tErrorMsg & "Error status detailed report for " & uApp.App_name & "." & vbCr
@@ -72,7 +72,7 @@ Partial Module Kernel_common
         tErrorMsg = tErrorMsg & "1c: " & uError.Extra & vbCr
 
         If uError.Message <> "" Then
-            If Left(uError.Message, 17) = "An error occured" Then
+            If Left(uError.Message, 16) = "An error occured" Then
                 Debugger.Break()
                 ' When the message matches, it is left out of the "Error message" line and
                 ' Terminating is raised instead. Any non-zero Terminating makes the text-file
@@ -93,10 +93,10 @@ Partial Module Kernel_common
         tErrorMsg = tErrorMsg & "1j: " & uError.Reported & vbCr
 
         If tMessage <> "" Then
-            If Right$(tMessage, Len(tMessage)) <> "." Then
+            If Right$(tMessage, 1) <> "." Then
                 tMessage = tMessage & "."
             End If
-            tErrorMsg = tErrorMsg & "Extra message: " & tMessage & "." & vbCr
+            tErrorMsg = tErrorMsg & "Extra message: " & tMessage & vbCr
         End If
         tErrorMsg = tErrorMsg & vbCr
         tErrorMsg = tErrorMsg & "2a: " & uLIS.Config_loc & vbCr
