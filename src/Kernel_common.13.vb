@@ -98,12 +98,12 @@ Partial Module Kernel_common
                 uLocals.Msg = Left(uFile.Text_read_line, InStr(uFile.Text_read_line, "#")) & Replace(Format(uApp.App_revision_date, "MM/dd/yyyy"), ".", "/") & "# ' M/d/y." & vbCrLf
 
                 ' Print adds no line end, so the vbCrLf in the message ends the rewritten line.
-                Print(2, uLocals.Msg)
+                If InStr(uFile.Text_read_line, ".App_revision_date = ") > 0 Then Print(2, uLocals.Msg)
 
-                Do
+                Do Until EOF(1) = True
                     uFile.Text_read_line = LineInput(1)
                     PrintLine(2, uFile.Text_read_line)
-                Loop Until EOF(1) = True
+                Loop
 
                 ' Both files must be closed before FileCopy overwrites Kernel.vb, which is held
                 ' open as file 1 until here.
@@ -126,7 +126,7 @@ Partial Module Kernel_common
             End If
         End If
 
-        uLocals.Success = udtBoolean_extended.True_
+        If uLocals.Status <> "Failed" Then uLocals.Success = udtBoolean_extended.True_
 
 ' Also reached by falling through after success. Err.Number is then 0, so only the status and log
 ' steps run.
@@ -162,6 +162,7 @@ Exception_handler:
                         Error_display(uLocals)
                 End Select
             End If
+            FileClose(1, 2)
         End If
 
         If uLocals.Status <> "Cancelled" And uLocals.Status <> "Failed" Then
@@ -549,6 +550,7 @@ Ender:
                     Case Is = 0
                         uLocals.Error_count -= 1
                         Error_clear(uLocals, False)
+                        GoTo Ender_status
                         Resume 'Resumes at the beginning of the subroutine
                         Resume Next
                     Case Else
