@@ -87,9 +87,9 @@ Partial Module Kernel_common
                     If English_name = "" Then _
                         English_name = tCountry
 
-                    Currency_english_name = "G.B. pound"
+                    Currency_english_name = "Euro"
                     Currency_native_name = Currency_english_name
-                    Currency_tla = "GBp"
+                    Currency_tla = "EUR"
 
                     If Currency_format = "" Then _
                         Currency_format = "##,###,###,##0.00"
