@@ -105,9 +105,10 @@ Partial Module Kernel_common
                 tChanged = True
                 boolSuccess = True
                 udtLocals.Success = udtBoolean_extended.True_
+                uError.Extra = "Path created: " & udtFile.File_path & "."
+            Else
+                udtLocals.Success = udtBoolean_extended.False_
             End If
-            uError.Extra = "Path created: " & udtFile.File_path & "."
-            udtLocals.Success = udtBoolean_extended.False_
         End If
         'Display.
         frmMain.txtDiagnostic_result_append(" Passed." & Chr(13) & Chr(10))
@@ -293,21 +294,21 @@ Error_handler:
                 Select Case udtLocals.Error_number
                     Case 5, 75 'Looks for Invalid procedure call or, Path/File access error, error numbers.
                         ' The action string picks the resume point, so udtLocals.Action must hold
-                        ' one of the declared values when the error is raised.
+                        ' one of the matched values when the error is raised.
                         Select Case udtLocals.Action
-                            Case strAction_appdata_create
+                            Case strAction_appdata_create, "Create Profile_path"
                                 Err.Clear()
                                 Error_clear(udtLocals, False)
                                 udtLocals.Success = udtBoolean_extended.False_
                                 ' Resuming at the label clears the error and carries on with the
                                 ' next folder check.
                                 Resume Skip_Profile_path_check
-                            Case strAction_profile_create
+                            Case strAction_profile_create, "Create Appdata_path"
                                 Error_clear(udtLocals, False)
                                 udtLocals.Success = udtBoolean_extended.False_
                                 Resume Skip_Appdata_path_check
                             Case strAction_prog_files_create, strAction_res_create _
-                                ,strAction_short_name_create
+                                ,strAction_short_name_create, "Create Prog_file_path", "Create Short_name"
                                 uError.Number = Nothing
                                 frmMain.Statuslabel1_set(uError.Description, Color.Red, FontStyle.Regular)
                                 uOp.Subr = udtLocals.Subr
@@ -488,6 +489,13 @@ Check_folders_completion:
                                         ' per-user folder, so this loop is abandoned after it.
                                         First_run_check_resources(tChanged)
                                         GoTo Check_res_completion
+                                    Else
+                                        udtLocals.Error_description = ex.Message
+                                        udtLocals.Error_count += 1
+                                        udtLocals.Success = udtBoolean_extended.False_
+                                        If Not udtLocals.Continue_ Then
+                                            GoTo Check_res_folder_completion
+                                        End If
                                     End If
                                 End Try
                             End If
@@ -495,11 +503,13 @@ Check_folders_completion:
                     Else
                         boolReplace = True
                     End If
-                    'Resource not found.
-                    udtLocals.Msg = "A required file is missing, " & Replace(udtLocals.Action, "Check ", "") & "." & Chr(13) & Chr(10)
-                    udtLocals.Msg &= "Please re-install " & uAPP.App_name & "."
-                    Msgbox_LIS_top(udtLocals.Msg, udtAlert_types.Critical, udtDialogue_types.Okay_only, udtLocals.Subr)
-                    GoTo Check_res_completion
+                    If boolReplace Then
+                        'Resource not found.
+                        udtLocals.Msg = "A required file is missing, " & Replace(udtLocals.Action, "Check ", "") & "." & Chr(13) & Chr(10)
+                        udtLocals.Msg &= "Please re-install " & uAPP.App_name & "."
+                        Msgbox_LIS_top(udtLocals.Msg, udtAlert_types.Critical, udtDialogue_types.Okay_only, udtLocals.Subr)
+                        GoTo Check_res_completion
+                    End If
                 Else
                     frmMain.txtDiagnostic_result_append(" Passed." & Chr(13) & Chr(10))
                 End If
