@@ -17,12 +17,15 @@ Partial Module Kernel_common
         Dim Tint_step As Short
         Dim Tint_target_step As Short                                           ' Integer variable containing the targeted step numer
         Dim Tstring_file_to_be_deleted As String
+        Dim Rechecking As Boolean                                               ' True when this call is itself the check run again
 
 #Region "Initialize"
         ' Initialize local variables
         Locals = Nothing
         Declaration_ = Nothing
         Locals.Subr = "Installed check"
+        ' Read before Log_write below, which clears uOp.Called_from.
+        Rechecking = (uOp.Called_from = Locals.Subr)
 
         ' Log the subroutine actions
         Locals.Status = "Initiation"
@@ -276,8 +279,13 @@ Partial Module Kernel_common
 
             Stop
 
-            ' Runs the whole check again. Only its uOp.Success decides this call's outcome.
-            Installed_check()
+            ' Runs the whole check again, once only. Only its uOp.Success decides this call's outcome.
+            If Rechecking Then
+                uOp.Success = False
+            Else
+                uOp.Called_from = Locals.Subr                   ' Update called from
+                Installed_check()
+            End If
             uOp.Subr = Locals.Subr                              ' Reset "Called_from" used by the called subroutine
 
             If Not uOp.Success Then
