@@ -1,11 +1,12 @@
 Imports System.Globalization
+Imports System.Text.RegularExpressions
 
 Partial Module Kernel_common
 
     ''' <summary>
     ''' Both the caller's variable (passed ByRef) and the return value carry the converted text.
-    ''' Each Replace is case-sensitive and matches anywhere, including inside longer words, so a
-    ''' rule fires on any occurrence of its exact text, not only on whole words.
+    ''' Each rule is case-sensitive. Most match anywhere, including inside longer words, so such a
+    ''' rule fires on any occurrence of its exact text; a few match only whole words.
     ''' </summary>
     Function English_convert_fn(ByRef tString As String, Optional ByVal tSilent As Boolean = False, Optional ByVal tSource_is_scn As Boolean = False) As String
 
@@ -37,20 +38,20 @@ Partial Module Kernel_common
         tString = Replace(tString, "honor", "honour")
         If tSource_is_scn Then tString = Replace(tString, "i/c", "I.C.")
         ' This line is not an If, so both replacements always run.
-        tString = Replace(tString, " ive ", " I've ") : tString = Replace(tString, "ize", "ise")
+        tString = Replace(tString, " ive ", " I've ") : tString = Regex.Replace(tString & "", "\b(?!(?:s|pr|se|ma|ba)ize)(\w+)ize", "$1ise")
         tString = Replace(tString, "jewelry", "jewellery")
         If tSource_is_scn Then tString = Replace(tString, "LATAM", "LatAm")
         tString = Replace(tString, "ltd ", "Ltd. ")
         tString = Replace(tString, "mag ", "magazine ")
-        tString = Replace(tString, "mens", "men's") : tString = Replace(tString, "mold", "mould")
+        tString = Regex.Replace(tString & "", "\b(wo)?mens\b", "$1men's") : tString = Replace(tString, "mold", "mould")
         tString = Replace(tString, "non ", "non-")
-        tString = Replace(tString, "pal", "PAL")
+        tString = Regex.Replace(tString & "", "\bpal\b", "PAL")
         tString = Replace(tString, "pkg", "package")
         If tSource_is_scn Then tString = Replace(tString, "pts/sp", "PTS-SP")
-        tString = Replace(tString, "pty ", "Pty. ")
+        tString = Regex.Replace(tString & "", "\bpty ", "Pty. ")
         tString = Replace(tString, "p/l", "Pty. Ltd. ")
         If tSource_is_scn Then tString = Replace(tString, "r/d", "rundown")
-        If tSource_is_scn Then tString = Replace(tString, "rons", "Ron's")
+        If tSource_is_scn Then tString = Regex.Replace(tString & "", "\brons\b", "Ron's")
         ' In a single-line If, every statement after Then belongs to it, so the second replacement
         ' here also runs only when tSource_is_scn is set.
         If tSource_is_scn Then tString = Replace(tString, "Scientoloy", "Scientology") : tString = Replace(tString, "SCN", "Scientology")
@@ -61,7 +62,7 @@ Partial Module Kernel_common
         ' line.
         If tSource_is_scn Then tString = Replace(tString, "trs ", "TR's ") : tString = Replace(tString, " trs", " TR's")
         tString = Replace(tString, "vol ", "volume ")
-        If tSource_is_scn Then tString = Replace(tString, "wth", "TWTH")
+        If tSource_is_scn Then tString = Regex.Replace(tString & "", "\bwth\b", "TWTH")
 
         ' Nothing in this function sets Status to "Failed", so the run is always logged as a
         ' success.
@@ -363,7 +364,7 @@ L0:     If uL.Success <> udtBoolean_extended.False_ Then uL.Success = udtBoolean
         uDialogue.Alert = udtAlert_types.Information : uDialogue.Called_from = tCalled_from : uDialogue.Prompt = tPrompt : uDialogue.Dialogue_type = udtDialogue_types.Chooser
 
         ' With no items to choose from, the dialogue falls back to a critical, OK-only message.
-        If frmDialogue.cboDialogue_response.Items.Count = 0 Then Stop : uL.Msg = "Please define a set of items to choose from." : uDialogue.Alert = udtAlert_types.Critical : uDialogue.Dialogue_type = udtDialogue_types.Okay_only
+        If frmDialogue.cboDialogue_response.Items.Count = 0 Then Stop : uDialogue.Prompt = "Please define a set of items to choose from." : uDialogue.Alert = udtAlert_types.Critical : uDialogue.Dialogue_type = udtDialogue_types.Okay_only
 
         frmMain.Top_dialogue_preparation()
 

@@ -27,12 +27,15 @@ Public Class MusicTests
                               u & "sub\" & u & "c - third song.mp3 | " & v & "c, Third Song"}, Rows(program, u))
 
                 ' Issues 21 and 27: View > Refresh, right after the tab was chosen, lists the files
-                ' again with a file added meanwhile, and ends at "ready".
+                ' again with the files added meanwhile, and ends at "ready". Words that hold a
+                ' spelling rule's letters, as "empty", "palace" and "size" do, are kept whole.
                 Mp3_make(u & "d - fourth song.mp3", "", "", "")
+                Mp3_make(u & "e - empty palace size.mp3", "", "", "")
                 program.Run(Sub() Global.Template.My.MyProject.Forms.frmMain.RefreshToolStripMenuItem.PerformClick())
                 Assert.Equal({u & "a - first song (first album).mp3 | " & v & "a, First Song (First Album)",
                               u & "b - second song.mp3 | " & v & "b, Second Song",
                               u & "d - fourth song.mp3 | " & v & "d, Fourth Song",
+                              u & "e - empty palace size.mp3 | " & v & "e, Empty Palace Size",
                               u & "sub\" & u & "c - third song.mp3 | " & v & "c, Third Song"}, Rows(program, u))
                 Assert.Equal("Template: ready.", CStr(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.ToolStripStatusLabel1.Text)))
 
