@@ -163,6 +163,8 @@ Partial Module Kernel_common
                     uUser.Preferences_changed = True
                 Catch ExceptionErr As Exception
                     Stop
+                    FileClose(1)
+                    vFile.Open_file = ""
                     uLocal.Error_description = ExceptionErr.Message
                     Error_handler_for_text_file(uLocal)
                     If uLocal.Action = "Resume" Then
