@@ -409,6 +409,8 @@ Error_handler:
 
 Resume_here:
 
+        If tFile.Open_file <> "" Then FileClose(tFile.Free_file) : tFile.Open_file = ""
+
         ' State success or otherwise here.
         If tLocals.Error_count > 0 Or tLocals.Status = "Cancelled" Or tLocals.Status = "Failed" Or uOp.Event_ = "" Or uError.Number <> Nothing Then
             tLocals.Success = udtBoolean_extended.False_
@@ -479,6 +481,7 @@ Error_handler:
                 tLocals.Action = ""
                 Resume
             End If
+            If tFile.Open_file <> "" Then FileClose(tFile.Free_file) : tFile.Open_file = ""
         End If
         ' Do not fall into a land of infinite recursion here. 
 
@@ -522,7 +525,7 @@ Error_handler:
 
         uOp.Success = True
 
-        If tLocals.Status = "Cancelled" Or tLocals.Status = "Failed" Then tLocals.Status = "Failed" : tLocals.Success = udtBoolean_extended.False_ Else tLocals.Status = "Completion"
+        If tLocals.Status = "Cancelled" Or tLocals.Status = "Failed" Then tLocals.Status = "Failed" : tLocals.Success = udtBoolean_extended.False_ Else tLocals.Status = "Completion" : tLocals.Success = udtBoolean_extended.True_
         ' The speech level is Minimal, so this entry is logged but never spoken.
         Log_write(tLocals, e_Speech_level.Minimal)
 
