@@ -246,14 +246,14 @@ L1:
             Dim Regis_value As String = ""
 
             '  get the default value of the key
-            Regis_value = Regis_Key_1.GetValue("").ToString
+            Regis_value = If(Regis_Key_1?.GetValue(""), "").ToString
 
             Dim temp_tag As String = ""
 
             '  connect to the local machine registry
             Using Regis_Key As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(temp_tag)
-                '  get the default value of the key
-                Registry_get_value_fn = Regis_Key.GetValue("").ToString
+                '  return the default value read from the current user key
+                Registry_get_value_fn = Regis_value
             End Using
         End Using
     End Function
