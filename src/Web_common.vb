@@ -151,7 +151,10 @@ Public Sub Internet_connection_check(Optional ByVal tUrl As String = Nothing)
 
 
     '-----------------------------------------------------------------------------------------------
-    If Not Success_net Then Speak_it(L.Subr, "I cannot detect the internet.", 2)
+    If Not Success_net Then
+      Speak_it(L.Subr, "I cannot detect the internet.", 2)
+      L.Status = "Failed"
+    End If
     uOp.Subr = L.Subr
 
   End If
@@ -275,6 +278,17 @@ Public Function Get_default_browser_fn() As String
           Get_default_browser_fn = RegKey_machine.GetValue("").ToString
         End If
       End Using
+
+      ' If not found above, look in the 64-bit registry view of a 64-bit operating system.
+      If Get_default_browser_fn = "" AndAlso System.Environment.Is64BitOperatingSystem Then
+        Using RegKey_base As Microsoft.Win32.RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
+          Using RegKey_64 As Microsoft.Win32.RegistryKey = RegKey_base.OpenSubKey("SOFTWARE\Clients\StartMenuInternet\" & RegVal)
+            If RegKey_64 IsNot Nothing AndAlso RegKey_64.GetValue("") IsNot Nothing Then
+              Get_default_browser_fn = RegKey_64.GetValue("").ToString
+            End If
+          End Using
+        End Using
+      End If
     End If
   End Using
 
@@ -412,6 +426,7 @@ Public Sub Me_web_update()
 
   If mInternet.Server_address Is Nothing Then
     L.Error_description = "Invalid server name or address."
+    L.Error_count += 1
     MessageBox.Show(L.Error_description, "Cannot connect to server.", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 
   Else
@@ -455,7 +470,7 @@ Finish:
   Else
     L.Status = "Completion"
   End If
-  uOp.Success = True
+  uOp.Success = (L.Success <> udtBoolean_extended.False_)
   Log_write(L, 1, False)
 
 End Sub 'Me_web_update()
