@@ -37,21 +37,24 @@ Module Xml_
             Inp.Free_file = FreeFile()
             FileOpen(Inp.Free_file, tFile_name, OpenMode.Input)
 
-            Do
-                ' Input reads one comma- or line-delimited field per call. If no field holds the
-                ' opening tag, reading runs past end of file and raises an error.
-                Input(Inp.Free_file, Msg)
-            Loop Until InStr(Msg, "<" & tTag & ">") <> 0
+            Do While Not EOF(Inp.Free_file)
+                ' LineInput reads one line per call. If no line holds the opening tag, reading
+                ' stops at end of file and "" is returned.
+                Msg = LineInput(Inp.Free_file)
+                If InStr(Msg, "<" & tTag & ">") <> 0 Then Exit Do
+            Loop
 
-            ' When both tags are in one field, removing them leaves the value. For example, "
+            ' When both tags are in one line, removing them leaves the value. For example, "
             ' <Name>Bob</Name>" gives "  Bob", then "Bob" after Trim. Otherwise the whole next
-            ' field is taken as the value.
-            If InStr(Msg, "</" & tTag & ">") <> 0 Then
+            ' line is taken as the value.
+            If InStr(Msg, "<" & tTag & ">") = 0 Then
+                Ric = ""
+            ElseIf InStr(Msg, "</" & tTag & ">") <> 0 Then
                 Ric = Msg
                 Ric = Replace$(Ric, "<" & tTag & ">", "")
                 Ric = Replace$(Ric, "</" & tTag & ">", "")
-            Else
-                Input(Inp.Free_file, Ric)
+            ElseIf Not EOF(Inp.Free_file) Then
+                Ric = LineInput(Inp.Free_file)
             End If
 
             Ric = Trim$(Ric)
@@ -125,8 +128,8 @@ Exit_Function:
     Public Sub Xml_write_tag_with_value_and_attribute(ByRef tFreefile As Short, tTag_name As String, tTag_value As String, _
                                                       tAttribute_name As String, tAttribute_value As String)
 
-        ' Only the element value is escaped; the attribute value is written exactly as passed.
-        PrintLine(tFreefile, "<" & tTag_name & " " & tAttribute_name & "=""" & tAttribute_value & """" & _
+        ' Both the element value and the attribute value are escaped.
+        PrintLine(tFreefile, "<" & tTag_name & " " & tAttribute_name & "=""" & Xml_clean_value(tAttribute_value) & """" & _
                IIf(tTag_value = "", "/>", ">" & Xml_clean_value(tTag_value) & "</" & tTag_name & ">"))
 
     End Sub
@@ -165,7 +168,7 @@ Exit_Function:
 
         ' The helpers here return "" for "no result", so an empty-string list is passed straight
         ' back as "".
-        If (tNode_list = "") Then
+        If (tNode_list Is Nothing OrElse (TypeOf tNode_list Is String AndAlso CStr(tNode_list) = "")) Then
             Return ""
         End If
 
@@ -245,7 +248,7 @@ Exit_Function:
         ' The position is held by the list object, not passed in.
         Xml_node = tNode_list.NextNode()
 
-        If Xml_node = "" Then
+        If Xml_node Is Nothing OrElse (TypeOf Xml_node Is String AndAlso CStr(Xml_node) = "") Then
             Return ""
         End If
 
@@ -259,7 +262,7 @@ Exit_Function:
 
         ' An empty-string node from the getters returns "" instead of calling GetAttribute on a
         ' string.
-        If (tNode = "") Then
+        If (tNode Is Nothing OrElse (TypeOf tNode Is String AndAlso CStr(tNode) = "")) Then
             Return ""
         End If
 
