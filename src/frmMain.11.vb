@@ -293,7 +293,7 @@ Partial Public Class frmMain
       If uOp.Form_initialising
         uApp.Progressbar_steps_total += 1
       Else
-        uApp.Progressbar_steps_total = 1
+        uApp.Progressbar_steps_total += 1
       End If
 
       Environment_dump(False)
@@ -332,7 +332,11 @@ Partial Public Class frmMain
     For Each li As ListViewItem In lstvSystem_information.Items
       ' Every row name comes from the same property list, so each lookup finds its property. A
       ' Nothing result here would fail on ToString.
-      li.SubItems.Add(System_information_get_property_value_fn(li.Text).ToString)
+      If li.SubItems.Count > 1
+        li.SubItems(1).Text = System_information_get_property_value_fn(li.Text).ToString
+      Else
+        li.SubItems.Add(System_information_get_property_value_fn(li.Text).ToString)
+      End If
     Next
 
     ' Sized only after the values are in, so the column fits the longest value.
