@@ -226,10 +226,12 @@ Maximise:
 
                     Debugger.Break()
                     For Each tArg As String In My.Application.CommandLineArgs
-                        tLocals.Msg = tArg.Chars(1)  ' Character selection is zero-based
-                        tLocals.Msg = CStr(Val(tArg.Chars(1))) ' Werks
-                        tLocals.Msg = tArg.Chars(2)  ' Character selection is zero-based ' Why did that not work?
-                        tLocals.Msg = tArg.Chars(3)  ' the "/" is not recorded in tArg.Chars(0)
+                        If tArg.Length >= 4 Then
+                            tLocals.Msg = tArg.Chars(1)  ' Character selection is zero-based
+                            tLocals.Msg = CStr(Val(tArg.Chars(1))) ' Werks
+                            tLocals.Msg = tArg.Chars(2)  ' Character selection is zero-based ' Why did that not work?
+                            tLocals.Msg = tArg.Chars(3)  ' the "/" is not recorded in tArg.Chars(0)
+                        End If
                     Next
             End Select
 
