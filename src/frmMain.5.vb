@@ -191,7 +191,7 @@ Exit_:
         uOp.Subr = "Hide tabControl_top tabs"
         '----------------------------
 
-        tabControl_main.TabPages.Remove(tabFirst_run_wizard)
+        tabControl_top.TabPages.Remove(tabFirst_run_wizard)
 
         '----------------------------
         uOp.Success = 1
@@ -243,7 +243,9 @@ Exit_:
 
             '---------------------------
             '-- Handle failure.
-            If uOp.Event_ = "" Or Not uOp.Success Or Not uError.Number = 0 Or uApp.Terminating > 0 Then Stop : Locals.Error_count += 1 : Locals.Status = "Cancelled" : Locals.Success = udtBoolean_extended.False_ : GoTo Exit_
+            If Not uOp.Subr = Locals.Subr Then
+                If uOp.Event_ = "" Or Not uOp.Success Or Not uError.Number = 0 Or uApp.Terminating > 0 Then Stop : Locals.Error_count += 1 : Locals.Status = "Cancelled" : Locals.Success = udtBoolean_extended.False_ : GoTo Exit_
+            End If
             '---------------------------
             uOp.Success = 0
 
@@ -539,9 +541,10 @@ Result_check:
 
 Exit_:
         Me.Refresh()
-        ' Success is reported False only when the prompt is the missing-Called_from message. The
-        ' other two substituted prompts still count as success.
-        If uDialogue.Prompt = "Please ensure that uDialogue.Called_from is set." Then Stop : Locals.Success = udtBoolean_extended.False_ Else Locals.Success = udtBoolean_extended.True_
+        ' Success is reported False when the prompt is the missing-Called_from message, or when an
+        ' error, cancellation or failure was recorded. The other two substituted prompts still
+        ' count as success.
+        If uDialogue.Prompt = "Please ensure that uDialogue.Called_from is set." Or Not Locals.Error_count = 0 Or Locals.Status = "Cancelled" Or Locals.Status = "Failed" Then Stop : Locals.Success = udtBoolean_extended.False_ Else Locals.Success = udtBoolean_extended.True_
         '--------------------------------------------------------------------------------
 Clean_up:
         uOp.Subr = ""
