@@ -438,6 +438,7 @@ Exit_sub:
             First_run_wizard_set(True)
             If uOp.Event_ = "" Or Not uOp.Success Or uError.Number <> 0 Or uApp.Terminating > 0 Then
                 Stop
+                uLoc.Status = "Failed"
                 uLoc.Success = udtBoolean_extended.False_
             End If
             ' Reset so the wizard's result is not read after this point. The value callers read is
