@@ -187,7 +187,7 @@ Skip_error_reset:
                         Case 5
                             Select Case mP.Action
                                 Case "Activate tab"
-                                    If uError.Description = "Value cannot be null." & vbNewLine & _
+                                    If mP.Error_description = "Value cannot be null." & Environment.NewLine & _
                                                             "Parameter name: tabPage" Then
                                         uUser.Tab_last = tabHome.Name
                                         ' Retries activation after Tab_last has been pointed at
