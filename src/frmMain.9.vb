@@ -597,7 +597,8 @@ Partial Public Class frmMain
 
             ' Blank values are not added as filter choices.
             For i = 0 To uMemory.Rows_affected - 1
-                If uMemory.Dataset.Tables(uMemory.Table_name).Rows(i)("Subr") _
+                If Not IsDBNull(uMemory.Dataset.Tables(uMemory.Table_name).Rows(i)("Subr")) _
+                AndAlso uMemory.Dataset.Tables(uMemory.Table_name).Rows(i)("Subr") _
                 <> "" Then _
                 cboMemory_query_subr.Items.Add(uMemory.Dataset.Tables( _
                 uMemory.Table_name).Rows(i)("Subr"))
@@ -620,7 +621,8 @@ Partial Public Class frmMain
             uOp.Success = False
 
             For j = 0 To uMemory.Rows_affected - 1
-                If uMemory.Dataset.Tables(uMemory.Table_name).Rows(j)("Action") _
+                If Not IsDBNull(uMemory.Dataset.Tables(uMemory.Table_name).Rows(j)("Action")) _
+                AndAlso uMemory.Dataset.Tables(uMemory.Table_name).Rows(j)("Action") _
                 <> "" Then _
                 cboMemory_query_action.Items.Add(uMemory.Dataset.Tables( _
                 uMemory.Table_name).Rows(j)("Action"))
