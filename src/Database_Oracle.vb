@@ -15,7 +15,7 @@ Module Database_Oracle
         sSql = UCase(Left(tDb.Cmd_str, InStr(tDb.Cmd_str, " ") - 1))
 
         ' The replacement is case-sensitive and applies to every statement.
-        tDb.Cmd_str = Replace(tDb.Cmd_str, "ALTER TABLE", "MODIFY COLUMN")
+        tDb.Cmd_str = Replace(tDb.Cmd_str, "ALTER COLUMN", "MODIFY")
 
     End Sub
 End Module
