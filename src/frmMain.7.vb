@@ -206,9 +206,9 @@ exitnow:
 
         If uOp.Called_from = uLocals.Subr Then uOp.Called_from = ""
 
-        Statuslabel1_set("Loading...", False)
-        Statuslabel2_set("", Nothing)
         uOp.Subr = ""
+        Statuslabel1_set("", False)
+        Statuslabel2_set("", Nothing)
 
         If uLocals.Success = udtBoolean_extended.True_ Then uOp.Success = True Else uOp.Success = False
     End Sub

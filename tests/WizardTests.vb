@@ -52,6 +52,7 @@ Public Class WizardTests
             program.Run(Sub() Global.Template.My.MyProject.Forms.frmMain.btnFirst_run_cancel.PerformClick())
             Assert.Equal("(hidden)", Wizard(program))
             Assert.True(CBool(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.txtCon_help.Visible)), "The help pane is not back.")
+            Assert.Equal("Template: ready.", CStr(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.ToolStripStatusLabel1.Text)))
             Assert.True(CBool(program.Eval(Function() uOp.Form_loaded AndAlso Not Global.Template.My.MyProject.Forms.frmMain.IsDisposed)))
             Assert.False(CBool(Memory(machine, "SELECT First_run_wizard FROM Preference")(0)))
 
