@@ -48,7 +48,7 @@ Partial Module Database_common
     ''' uUser and uReg, with the field to column mapping of Preferences_write, plus
     ''' Reg_30_day_trial_from_date, which the trial check needs. A null column leaves the value in
     ''' memory as it is. A stored App_build or App_revision later than this build's opens the
-    ''' Critical "This is not the latest version of" dialogue, whose OK ends the run (frmMain.6.vb).
+    ''' Critical "This is not the latest version of" dialogue, whose OK ends the run (frmMain.Dialogue_answers_help.vb).
     ''' With no row, the first one is inserted through Preference_insert_first and read back. With
     ''' more than one, the first is read and Preferences_duplicate_fix removes the last. Then
     ''' Preferences_load_local and Preferences_load_environment_dump_completed_date run, and

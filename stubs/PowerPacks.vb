@@ -1,6 +1,6 @@
 ' Stand-in for Microsoft.VisualBasic.PowerPacks (Visual Basic Power Packs, Microsoft.VisualBasic.PowerPacks.Vs.dll),
 ' which is neither in Mono nor on NuGet. Only what the form designer uses (frmMain.Designer.vb,
-' frmMain.2.Designer.vb): a ShapeContainer control holding LineShapes, which it draws itself.
+' frmMain.InitializeComponent.Designer.vb): a ShapeContainer control holding LineShapes, which it draws itself.
 
 Imports System.Drawing
 Imports System.Windows.Forms

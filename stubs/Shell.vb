@@ -4,7 +4,7 @@
 '    Web_.Facebook_page_likes_crawler. A browser is not rebuilt here: this plain stand-in keeps the
 '    address it was sent to and offers an empty page that has finished loading.
 '  * Shell32 ("Microsoft Shell Controls And Automation"): Shell, Folder and FolderItem, as used by
-'    frmMain.Determine_file_properties_get_extended_properties (frmMain.12.vb:17-74). The details
+'    frmMain.Determine_file_properties_get_extended_properties (frmMain.Music_tags.vb:17-74). The details
 '    come from the file system.
 
 Imports System.Globalization
