@@ -1,7 +1,7 @@
 ' Stand-in for System.Speech.Synthesis (System.Speech.dll, the Windows speech engine), which Mono
 ' does not have. There is no voice device here: the one installed voice speaks nowhere. Used by
-' Kernel_common.vb:11 (mSpeech), Kernel_common.4.vb Speak_it, Kernel_common.10.vb and
-' Kernel_common.12.vb.
+' Kernel_common.vb:11 (mSpeech), Kernel_common.Checks_and_speech.vb Speak_it, Kernel_common.Error_display.vb and
+' Kernel_common.Version_check.vb.
 
 Imports System.Collections.ObjectModel
 
