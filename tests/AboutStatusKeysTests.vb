@@ -32,7 +32,7 @@ Public Class AboutStatusKeysTests
         Return CStr(program.Eval(Function() Global.Template.My.MyProject.Forms.frmMain.tabControl_main.SelectedTab.Name))
     End Function
 
-    ' Issue 16: Help > About shows this build's version; Okay goes back; a second visit works (no
+    ' Help > About shows this build's version; Okay goes back; a second visit works (no
     ' overlapping links, the caption does not grow); each link, and status label 3, hands its address
     ' to the browser stand-in.
     <Fact>
@@ -70,7 +70,7 @@ Public Class AboutStatusKeysTests
         End Using
     End Sub
 
-    ' Issue 16: hovering the Settings Okay button shows its help and leaving restores the tab's; F1
+    ' Hovering the Settings Okay button shows its help and leaving restores the tab's; F1
     ' shows the F1 text; the wheel over the help box makes its font a point bigger.
     <Fact>
     Public Sub Context_help_hover_leave_F1_and_wheel()
@@ -95,7 +95,7 @@ Public Class AboutStatusKeysTests
         End Using
     End Sub
 
-    ' Issue 16: Ctrl+3 selects the third tab; Ctrl+PgUp and Ctrl+PgDn the next and previous tab, as the
+    ' Ctrl+3 selects the third tab; Ctrl+PgUp and Ctrl+PgDn the next and previous tab, as the
     ' code has it: Ctrl+PgDn on the first wraps to the last and Ctrl+PgUp on the last to the first (under Mono KeyValue carries the Ctrl bit, so the keys are read by
     ' KeyCode); after a key's tab change status label 1 is back to ready, not "working...".
     <Fact>
@@ -114,7 +114,7 @@ Public Class AboutStatusKeysTests
         End Using
     End Sub
 
-    ' Issue 16: on the Memory Query tab with a result shown (status label 2 gives the records found),
+    ' On the Memory Query tab with a result shown (status label 2 gives the records found),
     ' F5 clears the result and prepares the tab again; the status is ready afterwards.
     <Fact>
     Public Sub F5_on_memory_query_clears_its_result()

@@ -17,7 +17,7 @@ Public Class AdminTests
                                   End Function, {user_name, password}))
     End Function
 
-    ' Issues 12 and 20: the placeholders of the code's hidden values, or any other pair, are refused
+    ' The placeholders of the code's hidden values, or any other pair, are refused
     ' with the message, and so is an empty pair (the hidden values do not decrypt here); "logout"
     ' logs out; an empty password leaves Okay disabled; each returns to the last tab and keeps its
     ' message.

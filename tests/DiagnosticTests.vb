@@ -28,7 +28,7 @@ Public Class DiagnosticTests
         End Using
     End Sub
 
-    ' Issue 9: a day after the last dump, Settings > Diagnostics > Environment Dump writes the dump
+    ' A day after the last dump, Settings > Diagnostics > Environment Dump writes the dump
     ' anew, shows it, mails it to support with the zipped profile, and the date shows and is kept.
     <Fact>
     Public Sub Environment_dump_a_day_later_is_written_shown_mailed_and_kept()
@@ -63,7 +63,7 @@ Public Class DiagnosticTests
         End Using
     End Sub
 
-    ' Issue 9: First Run reports each check and shows today; Clear results empties the box; Check
+    ' First Run reports each check and shows today; Clear results empties the box; Check
     ' All runs the dump, the first run and the memory check in that order.
     <Fact>
     Public Sub First_run_clear_and_check_all()
@@ -89,7 +89,7 @@ Public Class DiagnosticTests
         End Using
     End Sub
 
-    ' Issue 9: a column dropped from the memory's Preference table is made again by Check Memory
+    ' A column dropped from the memory's Preference table is made again by Check Memory
     ' Structure and the program goes on (the next start asks nothing); so is the whole table, with
     ' the user's preferences written back into it. (International is not in the memory on this
     ' machine: the code checks it only on the development machine, in the program files memory.)
@@ -117,7 +117,7 @@ Public Class DiagnosticTests
             Assert.Equal(email, Assert.Single(Memory(machine, "SELECT Reg_email FROM Preference")))
             Assert.Contains("Checking table Preference... Table Preference exists. Check all fields... All fields exist.", Click(program, "btnDiagnostic_check_memory_structure"))
 
-            ' Issue 21: with the table lost while the program is closed, the start makes it again
+            ' With the table lost while the program is closed, the start makes it again
             ' (the level 05 diagnostic), reads the row that the repair wrote and goes on, asking
             ' for the email that was lost with the table.
             machine.Stop()

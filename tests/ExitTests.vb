@@ -4,7 +4,7 @@ Imports Xunit
 ''' <summary>Exit ends the process (End), so these tests run Template.exe as a child process on a
 ''' started machine's profile, under the test's Xvfb display, and drive its window with xdotool.</summary>
 Public Class ExitTests
-    ' Issue 17: after a move and a resize, Alt+F4 (File > Exit) ends the process with code 0; the
+    ' After a move and a resize, Alt+F4 (File > Exit) ends the process with code 0; the
     ' text log and the memory hold the shut-down rows and the salutation; the next start opens the
     ' window where it was left, and greets "Welcome back" (Last_use_fn: when no session has ended
     ' today and the last use before today is more than 7 days old).
@@ -38,7 +38,7 @@ Public Class ExitTests
         End Using
     End Sub
 
-    ' Issue 8: before the wizard's first completion, its Cancel (Escape) closes the program, which
+    ' Before the wizard's first completion, its Cancel (Escape) closes the program, which
     ' ends with code 0 and keeps the wizard for the next start.
     <Fact>
     Public Sub Wizard_Cancel_before_the_first_completion_ends_the_program()

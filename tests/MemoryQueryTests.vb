@@ -15,7 +15,7 @@ Public Class MemoryQueryTests
                                   End Function, choice), String())
     End Function
 
-    ' Issue 13: after two starts the log holds the sub-routine "Form load, part 2" with the action
+    ' After two starts the log holds the sub-routine "Form load, part 2" with the action
     ' "Start-up sequence completion." twice; First time lists the earliest first, Last time the
     ' latest first, How many times gives the count, and the status shows the records found.
     <Fact>

@@ -3,14 +3,14 @@ Imports System.Windows.Forms
 Imports Xunit
 
 ''' <summary>
-''' Issue 15, the Music renamer tab. Its folder is gMusic.Path_start, "\Users\pat_q\OneDrive\New stuff
+''' The Music renamer tab. Its folder is gMusic.Path_start, "\Users\pat_q\OneDrive\New stuff
 ''' and to do's", which is Music_folder here; each test makes its own uniquely named MP3 files there
 ''' and removes them, and what it saved, at the end.
 ''' </summary>
 Public Class MusicTests
     Private Const Music_folder As String = "/Users/pat_q/OneDrive/New stuff and to do's"
 
-    ' Issue 15: the tab lists the MP3 files, a sub-folder's too, with their suggested names; a row
+    ' The tab lists the MP3 files, a sub-folder's too, with their suggested names; a row
     ' shows its parsed name beside the file's tag; the clear buttons, Swap and Google it.
     <Fact>
     Public Sub Music_tab_lists_shows_swaps_and_googles()
@@ -26,7 +26,7 @@ Public Class MusicTests
                               u & "b - second song.mp3 | " & v & "b, Second Song",
                               u & "sub\" & u & "c - third song.mp3 | " & v & "c, Third Song"}, Rows(program, u))
 
-                ' Issues 21 and 27: View > Refresh, right after the tab was chosen, lists the files
+                ' View > Refresh, right after the tab was chosen, lists the files
                 ' again with the files added meanwhile, and ends at "ready". Words that hold a
                 ' spelling rule's letters, as "empty", "palace" and "size" do, are kept whole.
                 Mp3_make(u & "d - fourth song.mp3", "", "", "")
@@ -65,8 +65,8 @@ Public Class MusicTests
         End Try
     End Sub
 
-    ' Issue 15: Save One asks for the name, writes the tag, moves the file (here from a sub-folder)
-    ' to Music\<Artist>\<Album>\<new name>.mp3 and removes its row. Issue 27: its buttons work on a
+    ' Save One asks for the name, writes the tag, moves the file (here from a sub-folder)
+    ' to Music\<Artist>\<Album>\<new name>.mp3 and removes its row. Its buttons work on a
     ' return visit to the tab, and a "The ..." artist's proposal is saved as it stands.
     <Fact>
     Public Sub Save_one_moves_the_file_under_artist_and_album_with_its_new_tag()

@@ -7,10 +7,10 @@ Public Class RegistrationTests
         Return CStr(program.Eval(Function() Main().ToolStripStatusLabel1.Text))
     End Function
 
-    ' Issue 11: Settings > Request Registration mails support the submission (again, after the
+    ' Settings > Request Registration mails support the submission (again, after the
     ' start's); after a restart, a wrong code from Help > Enter registration code is refused with
     ' the code's message, which stays in status 1 from the first time, the help pane back beside the
-    ' wizard's step 1 (issue 21), and so is one from
+    ' wizard's step 1, and so is one from
     ' Settings (frmDialogue); the program stays unregistered and the Settings label shows the trial.
     <Fact>
     Public Sub Request_is_mailed_and_wrong_codes_are_refused()

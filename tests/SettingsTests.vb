@@ -31,7 +31,7 @@ Public Class SettingsTests
     <DllImport("libX11.so.6")> Private Shared Function XCloseDisplay(display As IntPtr) As Integer
     End Function
 
-    ' Issue 10: a new user sets name, tray, dark and New Zealand; Okay keeps them in the Preference
+    ' A new user sets name, tray, dark and New Zealand; Okay keeps them in the Preference
     ' row and darkens the form; minimising hides the window to the tray and a click on the icon
     ' brings it back; after a restart Settings shows them again.
     <Fact>

@@ -52,7 +52,7 @@ Public Module Started
 End Module
 
 Public Class StartTests
-    ' Issue 7: a new user's start comes up ready with the wizard, the main form's tabs and icons
+    ' A new user's start comes up ready with the wizard, the main form's tabs and icons
     ' (its resources); the session is logged in the text
     ' log and the memory; the registration request reaches support; the second start asks for
     ' nothing and is in the trial. (Welcome back follows an exit: see ExitTests.)

@@ -14,7 +14,7 @@ Public Class SystemInformationTests
                                   End Function), String())
     End Function
 
-    ' Issue 14: the tab shows the environment dump and every SystemInformation property with its
+    ' The tab shows the environment dump and every SystemInformation property with its
     ' value; with the dump file gone, opening the tab makes it again.
     <Fact>
     Public Sub Shows_the_dump_and_the_properties_and_makes_a_missing_dump_again()

@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports Xunit
 
 Public Class WizardTests
-    ' Issue 8: a new user's start shows step 1 of 5; Next, Enter and Back give steps 2, 3 and 2, each
+    ' A new user's start shows step 1 of 5; Next, Enter and Back give steps 2, 3 and 2, each
     ' kept in the memory, and a restart resumes there; step 4's button reads "&Show me", then
     ' "&Start"; Start hides the wizard, selects Home and stores the completion, so the next start
     ' shows no wizard; View > First run wizard... brings it back at step 1.
@@ -36,7 +36,7 @@ Public Class WizardTests
 
     ' Once completed, the wizard opened again (here from the View menu on the Memory Query tab,
     ' where Form_minimum_size has no case) is only hidden by Cancel, the help pane back in its
-    ' place (issue 21), and the program goes on;
+    ' place, and the program goes on;
     ' Settings > "Run First Run wizard." opens it again at step 1, kept in the memory.
     <Fact>
     Public Sub After_completion_Cancel_only_hides_the_wizard_and_Settings_reopens_it()
