@@ -400,7 +400,7 @@ L0:         '--------------------------------------------
                 Stop
                 .Success = udtBoolean_extended.False_
                 uError.Count += 1
-                If .Error_count >= 20 Or uError.Count >= 20 Then
+                If .Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                     Infinite_loop(uLocals)
                 End If
                 frmMain.txtDiagnostic_result_append(.Subr & " check cancelled." & vbNewLine)
@@ -769,7 +769,7 @@ L0:
                 uError.Count += 1
                 ' Infinite_loop is called once either the local count or the app-wide uError.Count
                 ' reaches 20.
-                If .Error_count >= 20 Or uError.Count >= 20 Then
+                If .Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                     Infinite_loop(uLocals)
                 End If
 

@@ -281,7 +281,7 @@ Error_handler:
             uError.Count += 1
             ' Stops after 20 errors in this call or in total, because the handler resumes and
             ' could otherwise repeat.
-            If uL.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(uL)
+            If uL.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(uL)
 
             If uApp.Terminating = 0 Then
 
@@ -456,7 +456,7 @@ Error_handler:
             uL.Success = udtBoolean_extended.False_
 
             uError.Count += 1
-            If uL.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(uL)
+            If uL.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(uL)
 
             If uApp.Terminating = 0 Then
 
@@ -1101,7 +1101,7 @@ Error_handler:
             ' back into this routine. Failures expected while a table is repaired then do not
             ' count toward the limit of 20.
             If Not tDb.Upgrade_in_progress Then uError.Count += 1
-            If ubLocal.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(ubLocal)
+            If ubLocal.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(ubLocal)
 
             If ubLocal.Action = "Fill" Then ubLocal.Action = ""
 

@@ -105,7 +105,7 @@ ErrorHandler:
       ' More than 20 errors in one call is treated as a Resume Next loop and handed to
       ' Infinite_loop.
       If .Error_count _
-      > 20 _
+      > udtError.Infinite_loop_limit _
       Then Infinite_loop(udtLoc)
       If uApp.Terminating = udtBoolean_extended.False_ _
       Then

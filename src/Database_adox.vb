@@ -39,8 +39,8 @@ ErrorHandler:
          .Success = udtBoolean_extended.False_
          uError.Count += 1
          ' Stops at 20 errors in this call or 20 overall.
-         If .Error_count >= 20 _
-         Or uError.Count >= 20 _
+         If .Error_count >= udtError.Infinite_loop_limit _
+         Or uError.Count >= udtError.Infinite_loop_limit _
          Then Infinite_loop(udtLoc)
          If uApp.Terminating = udtBoolean_extended.False_ _
          Then

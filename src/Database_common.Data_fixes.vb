@@ -565,7 +565,7 @@ Cleanup:
             uError.Count = uError.Count + 1
             ' At 20 errors, counted either in this call or across calls in uError.Count,
             ' Infinite_loop is called.
-            If lLocals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(lLocals)
+            If lLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(lLocals)
         End If
 
 Exit_:

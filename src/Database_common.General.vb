@@ -524,7 +524,7 @@ Exit_sub:
             uError.Count = uError.Count + 1
 
             ' Twenty errors in this call, or twenty in total, is treated as a runaway loop.
-            If tLocals.Error_count >= 20 Or uError.Count >= 20 Then
+            If tLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                 Infinite_loop(tLocals)
             End If
 
@@ -540,7 +540,7 @@ Error_handler:
             tLocals.Success = udtBoolean_extended.False_
             uError.Count = uError.Count + 1
 
-            If tLocals.Error_count >= 20 Or uError.Count >= 20 Then
+            If tLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                 Infinite_loop(tLocals)
             End If
 

@@ -116,7 +116,7 @@ Trap_error:
     U.Success = udtBoolean_extended.False_
     uError.Count += 1
     ' After 20 errors, in this call or in total, control passes to Infinite_loop.
-    If U.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(U)
+    If U.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(U)
     
 Skip_error:
 
@@ -505,7 +505,7 @@ Trap_error:
       U.Error_count += 1
       U.Success = udtBoolean_extended.False_
       uError.Count += 1
-      If U.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(U)
+      If U.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(U)
       If uApp.Terminating = 0 Then
         Select Case U.Error_number
           

@@ -178,7 +178,7 @@ Error_handler:
 
         If Err.Number Then
             Stop : uLoc.Error_count += 1 : uLoc.Success = udtBoolean_extended.False_ : uError.Count += 1
-            If uLoc.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(uLoc)
+            If uLoc.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(uLoc)
             If uApp.Terminating = 0 Then
                 Select Case uLoc.Action
                     Case "Dataset fill"
@@ -387,7 +387,7 @@ Error_handler:
 
         If Err.Number Then
             Stop : uLoc.Error_count += 1 : uLoc.Success = udtBoolean_extended.False_ : uError.Count += 1
-            If uLoc.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(uLoc)
+            If uLoc.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(uLoc)
             If uApp.Terminating = ENUM_TERMINATING.False_ Then
                 Stop : Database_error_handler(uLoc, uDb)
                 ' Repeats the whole write when Database_error_handler leaves uOp.Success True.
@@ -477,7 +477,7 @@ Error_handler:
 
 Exit_sub:
         If uOp.Event_ = "" Or uLoc.Error_count <> 0 Or uError.Number <> Nothing Or uApp.Terminating > ENUM_TERMINATING.Form_loading Then Stop : uLoc.Success = udtBoolean_extended.False_ : uError.Count += 1
-        If uLoc.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(uLoc)
+        If uLoc.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(uLoc)
         GoTo Exit_sub_
 
 Error_handler:
@@ -485,7 +485,7 @@ Error_handler:
 
         If Err.Number Then
             Stop : uLoc.Error_count += 1 : uLoc.Success = udtBoolean_extended.False_ : uError.Count += 1
-            If uLoc.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(uLoc)
+            If uLoc.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(uLoc)
             If uApp.Terminating = ENUM_TERMINATING.False_ Then
                 Select Case uLoc.Error_number
                     Case -2147217904

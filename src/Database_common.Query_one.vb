@@ -70,8 +70,8 @@ Error_:
 
             ' Twenty errors, counted either within this call or across the application, hand
             ' control to Infinite_loop.
-            If uL.Error_count >= 20 Or
-               uError.Count >= 20 Then
+            If uL.Error_count >= udtError.Infinite_loop_limit Or
+               uError.Count >= udtError.Infinite_loop_limit Then
 
                 Infinite_loop(uL)
             End If
@@ -143,8 +143,8 @@ Error_:
             uL.Success = udtBoolean_extended.False_
             uError.Count += 1
 
-            If uL.Error_count >= 20 Or
-                uError.Count >= 20 Then Infinite_loop(uL)
+            If uL.Error_count >= udtError.Infinite_loop_limit Or
+                uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(uL)
 
             If uApp.Terminating = 0 Then
                 Select Case uL.Error_number

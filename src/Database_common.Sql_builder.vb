@@ -78,7 +78,7 @@ Partial Module Database_common
             Stop
             Local_.Success = udtBoolean_extended.False_
             uError.Count += 1
-            If Local_.Error_count >= 20 Or uError.Count >= 20 Then Call Infinite_loop(Local_)
+            If Local_.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Call Infinite_loop(Local_)
         End If
 
         If Local_.Error_count > 0 Or
@@ -484,7 +484,7 @@ Partial Module Database_common
             Stop
             Local_.Success = udtBoolean_extended.False_
             uError.Count += 1
-            If Local_.Error_count >= 20 Or uError.Count >= 20 Then Call Infinite_loop(Local_)
+            If Local_.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Call Infinite_loop(Local_)
         End If
 
         If Local_.Error_count > 0 Or
@@ -559,7 +559,7 @@ UpdateDone:
             Stop
             Local_.Success = udtBoolean_extended.False_
             uError.Count += 1
-            If Local_.Error_count >= 20 Or uError.Count >= 20 Then Call Infinite_loop(Local_)
+            If Local_.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Call Infinite_loop(Local_)
         End If
 
         If Local_.Error_count > 0 Or

@@ -156,7 +156,7 @@ Exit_sub:
             Locals.Success = udtBoolean_extended.False_
             uError.Count += 1
             ' After 20 errors, Infinite_loop is called to stop an endless retry.
-            If Locals.Error_count >= 20 Or uError.Count >= 20 Then Call Infinite_loop(Locals)
+            If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Call Infinite_loop(Locals)
         End If
 
         'Error handler
@@ -173,7 +173,7 @@ Error_handler:
             Locals.Success = udtBoolean_extended.False_
             uError.Count += 1
 
-            If Locals.Error_count >= 20 Or uError.Count >= 20 Then Call Infinite_loop(Locals)
+            If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Call Infinite_loop(Locals)
 
             If uApp.Terminating = 0 Then
                 uOp.Called_from = Locals.Subr
@@ -458,7 +458,7 @@ Exit_sub:
             Stop
             Locals.Success = udtBoolean_extended.False_
             uError.Count += 1
-            If Locals.Error_count >= 20 Or uError.Count >= 20 Then Call Infinite_loop(Locals)
+            If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Call Infinite_loop(Locals)
             frmMain.txtDiagnostic_result_append(Locals.Subr & " check cancelled." & vbNewLine)
         End If
 
@@ -555,7 +555,7 @@ Exit_sub:
             Stop
             Locals.Success = udtBoolean_extended.False_
             uError.Count += 1
-            If Locals.Error_count >= 20 Or uError.Count >= 20 Then Call Infinite_loop(Locals)
+            If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Call Infinite_loop(Locals)
         End If
 
         If Locals.Error_count > 0 Or Locals.Status = "Cancelled" Or Locals.Status = "Failed" Or Locals.Success = udtBoolean_extended.False_ Or uOp.Event_ = "" Or uError.Number <> 0 Or uApp.Terminating > 0 Then

@@ -64,7 +64,7 @@ Partial Module Database_common
             uError.Count += 1
 
             ' After 20 errors, in this routine or in total, Infinite_loop takes over.
-            If uLocals.Error_count >= 20 Or uError.Count >= 20 Then
+            If uLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
 
                 Infinite_loop(uLocals)
             End If
@@ -328,7 +328,7 @@ Err_:
 
             uError.Count += 1
 
-            If uLocals.Error_count >= 20 Or uError.Count >= 20 Then
+            If uLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
 
                 Infinite_loop(uLocals)
             End If

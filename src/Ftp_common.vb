@@ -71,7 +71,7 @@ Err_Renamed:
                 uError.Last_error_sub = uL.Subr
 
                 ' Twenty errors in this call or across the application hand over to Infinite_loop.
-                If uL.Error_count >= 20 Or uError.Count >= 20 Then
+                If uL.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                     Infinite_loop(uL)
                 End If
 

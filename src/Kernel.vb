@@ -104,7 +104,7 @@ Report_completion:
     uLocals.Success = udtBoolean_extended.False_
     uError.Count += 1
 
-    If (uLocals.Error_count >= 20) Or (uError.Count >= 20) Then Infinite_loop(uLocals)
+    If (uLocals.Error_count >= udtError.Infinite_loop_limit) Or (uError.Count >= udtError.Infinite_loop_limit) Then Infinite_loop(uLocals)
   End If
 
 
@@ -124,7 +124,7 @@ Trap_error:
     uError.Count += 1
     uError.Last_error_sub = uLocals.Subr
 
-    If (uLocals.Error_count >= 20) Or (uError.Count >= 20) Then Infinite_loop(uLocals)
+    If (uLocals.Error_count >= udtError.Infinite_loop_limit) Or (uError.Count >= udtError.Infinite_loop_limit) Then Infinite_loop(uLocals)
 
     If (uApp.Terminating = 0) Then
       Select Case uLocals.Error_number
@@ -572,7 +572,7 @@ Trap_error:
     uLocals.Success = udtBoolean_extended.False_
 
     uError.Count += 1
-    If (uLocals.Error_count >= 20) Or (uError.Count >= 20) Then Infinite_loop(uLocals)
+    If (uLocals.Error_count >= udtError.Infinite_loop_limit) Or (uError.Count >= udtError.Infinite_loop_limit) Then Infinite_loop(uLocals)
 
     If (uApp.Terminating = 0) Then
       Select Case uLocals.Error_number
@@ -813,7 +813,7 @@ Public Sub Kernel_distribute()
     uLocals.Success = udtBoolean_extended.False_
     uError.Count += 1
 
-    If (uLocals.Error_count >= 20) Or (uError.Count >= 20) Then Infinite_loop(uLocals)
+    If (uLocals.Error_count >= udtError.Infinite_loop_limit) Or (uError.Count >= udtError.Infinite_loop_limit) Then Infinite_loop(uLocals)
   End If
 
 
@@ -829,7 +829,7 @@ Trap_error:
     uLocals.Success = udtBoolean_extended.False_
 
     uError.Count += 1
-    If (uLocals.Error_count >= 20) Or (uError.Count >= 20) Then Infinite_loop(uLocals)
+    If (uLocals.Error_count >= udtError.Infinite_loop_limit) Or (uError.Count >= udtError.Infinite_loop_limit) Then Infinite_loop(uLocals)
 
     If (uApp.Terminating = 0) Then
       Select Case uLocals.Error_number

@@ -326,7 +326,7 @@ Exit_subroutine:
             uError.Count = uError.Count + 1                                     ' Count the error list for the uApp.currect session
 
             ' Twenty errors in this call, or twenty in the session, hand control to Infinite_loop.
-            If Locals.Error_count >= 20 Or uError.Count >= 20 Then
+            If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
 
                 Infinite_loop(Locals)                                           ' Go to infinte loop routine
 
@@ -551,7 +551,7 @@ exit_subroutine:
             Locals.Success = udtBoolean_extended.False_
             uError.Count = uError.Count + 1 ' Count the error list for the session
 
-            If Locals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(Locals) ' Go to infinte loop routine
+            If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(Locals) ' Go to infinte loop routine
 
         End If
 
@@ -748,7 +748,7 @@ Exit_error_trap:
                 Locals.Success = udtBoolean_extended.False_
                 uError.Count = uError.Count + 1      ' Count the error list for the Running count session
 
-                If Locals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(Locals)         ' Go to infinte loop routine
+                If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(Locals)         ' Go to infinte loop routine
 
                 If uApp.Terminating = 0 Then
 

@@ -521,7 +521,7 @@ GetOut:
                     uError.Count = uError.Count + 1
 
                     ' After 20 errors, locally or across calls, Infinite_loop is called.
-                    If Locals.Error_count >= 20 Or uError.Count >= 20 Then Call Infinite_loop(Locals)
+                    If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Call Infinite_loop(Locals)
 
                 End If
 
@@ -537,7 +537,7 @@ ErrorTrap:
                     Stop
                     Locals.Error_count = Locals.Error_count + 1
                     Locals.Success = udtBoolean_extended.False_
-                    If Locals.Error_count >= 20 Or uError.Count >= 20 Then Call Infinite_loop(Locals)
+                    If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Call Infinite_loop(Locals)
                     If uApp.Terminating = 0 Then
                         ' Every error number is displayed and ends at GetOutOut. While
                         ' terminating, nothing is displayed and execution falls through.

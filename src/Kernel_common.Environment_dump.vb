@@ -228,7 +228,7 @@ Check_results:
                 uLocal.Success = udtBoolean_extended.False_
                 uError.Count = uError.Count + 1
                 ' After 20 errors, counted locally or globally, control passes to Infinite_loop.
-                If (uLocal.Error_count >= 20 Or uError.Count >= 20) Then
+                If (uLocal.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit) Then
                     Infinite_loop(uLocal)
                 End If
 
@@ -246,7 +246,7 @@ Check_results:
                 uLocal.Status = "Failed"
                 uLocal.Success = udtBoolean_extended.False_
                 uError.Count = uError.Count + 1
-                If (uLocal.Error_count >= 20 Or uError.Count >= 20) Then
+                If (uLocal.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit) Then
                     Infinite_loop(uLocal)
                 End If
 

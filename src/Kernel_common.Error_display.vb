@@ -62,7 +62,7 @@ Partial Module Kernel_common
         If tError.Source = "" Then tError.Source = tLocals_external.Error_source
         ' From twenty errors on, the real description is replaced, so the user sees this text
         ' instead.
-        If tError.Count >= 20 Then
+        If tError.Count >= udtError.Infinite_loop_limit Then
             tError.Description = "Twenty or more uncaptured errors have been encountered."
         End If
         If tError.Description = "" And tError.Message = "" Then
@@ -225,7 +225,7 @@ Error_handler:
                 uError.Count += 1
                 ' Either the local count or the global count reaching twenty hands control to
                 ' Infinite_loop.
-                If tLocals.Error_count >= 20 Or uError.Count >= 20 Then
+                If tLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                     'this routine does not handle calls from the main loops
                     Infinite_loop(tLocals)
                 End If

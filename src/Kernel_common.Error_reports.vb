@@ -349,7 +349,7 @@ Partial Module Kernel_common
             Stop
             ' Once either the caller's count or the global count reaches 20, Infinite_loop is
             ' called before any other response.
-            If tLocals_external.Error_count >= 20 Or uError.Count >= 20 Then
+            If tLocals_external.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                 Call Infinite_loop(tLocals)
             End If
 

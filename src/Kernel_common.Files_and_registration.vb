@@ -167,7 +167,7 @@ L0:
             '   if error did not occur then set failed code
             uError.Count = uError.Count + 1
             ' After 20 errors, counted locally or across operations, Infinite_loop is called.
-            If This.Error_count >= 20 Or uError.Count >= 20 Then
+            If This.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                 Infinite_loop(This)
             End If
         End If
@@ -184,7 +184,7 @@ L1:
             This.Status = "Failed"
             This.Success = udtBoolean_extended.False_
             uError.Count = uError.Count + 1
-            If This.Error_count >= 20 Or uError.Count >= 20 Then
+            If This.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                 Infinite_loop(This)
             End If
             If uApp.Terminating = 0 Then
@@ -541,7 +541,7 @@ L0:
             This.Success = udtBoolean_extended.False_
             uError.Count = uError.Count + 1
             ' After 20 errors, counted locally or across operations, Infinite_loop is called.
-            If This.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(This)
+            If This.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(This)
             frmMain.txtDiagnostic_result_append(This.Subr & " check cancelled." & vbCrLf)
         End If
 L0:

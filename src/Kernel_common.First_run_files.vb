@@ -266,8 +266,8 @@ Skip_Short_name_check:
             udtLocals.Error_count += 1
             udtLocals.Success = udtBoolean_extended.False_
             uError.Count += 1
-            If udtLocals.Error_count >= 20 _
-                Or uError.Count >= 20 _
+            If udtLocals.Error_count >= udtError.Infinite_loop_limit _
+                Or uError.Count >= udtError.Infinite_loop_limit _
             Then Infinite_loop(udtLocals)
         End If
 
@@ -287,8 +287,8 @@ Error_handler:
             uError.Count += 1
             ' uError.Count is shared by nested calls, while Error_count is per call. The limit of
             ' 20 therefore bounds repeated fallbacks and recursion through Infinite_loop.
-            If udtLocals.Error_count >= 20 _
-                Or uError.Count >= 20 _
+            If udtLocals.Error_count >= udtError.Infinite_loop_limit _
+                Or uError.Count >= udtError.Infinite_loop_limit _
             Then Infinite_loop(udtLocals)
             If uAPP.Terminating = 0 Then
                 Select Case udtLocals.Error_number

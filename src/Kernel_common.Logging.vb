@@ -350,7 +350,7 @@ Exception_exit:
 
             ' Twenty errors in this call, or twenty counted globally, are treated as a runaway
             ' loop.
-            If tLocals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(tLocals)
+            If tLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(tLocals)
 
         End If
         ' End of error process.
@@ -368,7 +368,7 @@ Error_handler:
             tLocals.Status = "Failed"
 
             uError.Count += 1
-            If tLocals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(tLocals)
+            If tLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(tLocals)
 
             ' Termination state will be Continue until it is determined otherwise.
             If uApp.Terminating = e_Termination_state.Continue Then

@@ -95,7 +95,7 @@ Partial Module Kernel_common
             Debugger.Break()
             Locals.Success = udtBoolean_extended.False_
             uError.Count += 1
-            If Locals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(Locals)
+            If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(Locals)
             frmMain.txtDiagnostic_result_append(Locals.Subr & " check cancelled." & vbCrLf)
         End If
 
@@ -130,7 +130,7 @@ Bye:
             Debugger.Break()
             Locals.Success = udtBoolean_extended.False_
             uError.Count += 1
-            If Locals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(Locals)
+            If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(Locals)
         End If
         If Locals.Status = "Cancelled" Or Locals.Status = "Failed" Then
             Locals.Status = "Failed"
@@ -411,7 +411,7 @@ Bye:
             Debugger.Break()
             Locals.Success = udtBoolean_extended.False_
             uError.Count += 1
-            If Locals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(Locals)
+            If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(Locals)
         End If
         If Locals.Success <> udtBoolean_extended.False_ Then Locals.Status = "Completion"
         If uOp.Event_ <> "" And

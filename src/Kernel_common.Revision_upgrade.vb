@@ -143,7 +143,7 @@ Exception_handler:
 
             ' Resume can repeat the same error, so 20 errors in this routine or overall hand
             ' control to Infinite_loop.
-            If uLocals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(uLocals)
+            If uLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(uLocals)
 
             If uApp.Terminating = 0 Then
                 Select Case uLocals.Error_number
@@ -418,7 +418,7 @@ Ender:
             Stop
             uLocals.Success = udtBoolean_extended.False_
             uError.Count += 1
-            If uLocals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(uLocals)
+            If uLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(uLocals)
         End If
 Ender_dialogue:
         If uDialogue.Active = False Then
@@ -525,7 +525,7 @@ Exit_sub:
             Or uLocals.Steps_completed < uLocals.Steps_to_complete Or uOp.Event_ = "" Then
             Stop
             uLocals.Success = udtBoolean_extended.False_
-            If uLocals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(uLocals)
+            If uLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(uLocals)
         End If
 
 Ender:
@@ -543,7 +543,7 @@ Ender:
             uLocals.Status = "Failed"
             uLocals.Success = udtBoolean_extended.False_
 
-            If uLocals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(uLocals)
+            If uLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(uLocals)
 
             If uApp.Terminating = 0 Then
                 Select Case uLocals.Error_number

@@ -160,7 +160,7 @@ L0:     uL.Error_number = Err.Number : uL.Error_description = Err.Description : 
         If Err.Number Then
             Stop : uL.Error_count += 1 : uL.Success = udtBoolean_extended.False_ : uError.Count += 1
             ' Either the local or the global error count reaching 20 hands over to Infinite_loop.
-            If uL.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(uL)
+            If uL.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(uL)
             If uApp.Terminating = 0 Then Stop : Error_display(uL)
         End If
 

@@ -48,7 +48,7 @@ Partial Module Kernel_common
 #Region "Main start"
             .Action = "Main start"
             ' Either the caller's own count or the global count reaching 20 triggers shutdown.
-            If tLocals_external.Error_count >= 20 Or uError.Count >= 20 Then
+            If tLocals_external.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                 uApp.Terminating += 1
                 .Msg = "Probable infinite loop detected. Terminating processing now. Bummer."
                 uError.Message = .Msg
@@ -200,7 +200,7 @@ Partial Module Kernel_common
             Stop
             Locals.Success = udtBoolean_extended.False_
             uError.Count += 1
-            If Locals.Error_count >= 20 Or uError.Count >= 20 Then
+            If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                 Infinite_loop(Locals)
             End If
         End If

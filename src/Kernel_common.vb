@@ -374,7 +374,7 @@ ErrExit:
 
             '   Other static variable error checks to avoid infinite errors
             '   Can not call Infinite_loop while uError.Count is incrimenting. It will set it to the value it is examining
-            If uL.Error_count >= 20 Or uError.Count >= 20 Then
+            If uL.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                 '   Something has gone terribly wrong with this function
                 '   This function is embedded somewhere making THIS function never end (ouroboros)
                 '   or frmFirst_run is akilter
@@ -398,7 +398,7 @@ ErrHandler:
 
             '   Other static variable error checks to avoid infinite errors
             '   Can not call Infinite_loop while uError.Count is incrimenting. It will set it to the value it is examining
-            If uL.Error_count >= 20 Or uError.Count >= 20 Then
+            If uL.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                 '   Something has gone terribly wrong with this function
                 '   This function is embedded somewhere making THIS function never end (ouroboros)
                 '   or frmFirst_run is akilter

@@ -302,7 +302,7 @@ Error_:
 				uError.Count = uError.Count + 1
 				' After 20 errors in this call or across the application, control passes to
 				' Infinite_loop.
-				If .Error_count >= 20 Or uError.Count >= 20 Then
+				If .Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
 					Infinite_loop(uLocal)
 				End If
 
@@ -368,7 +368,7 @@ Error_:
 			uLocal.Success = udtBoolean_extended.False_
 
 			uError.Count = uError.Count + 1
-			If uLocal.Error_count >= 20 Or uError.Count >= 20 Then
+			If uLocal.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
 				Infinite_loop(uLocal)
 			End If
 
@@ -536,7 +536,7 @@ Error_:
 			uError.Count = uError.Count + 1
 			' After 20 errors, counted here or across the application, control passes to
 			' Infinite_loop.
-			If uLocal.Error_count >= 20 Or uError.Count >= 20 Then
+			If uLocal.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
 				Infinite_loop(uLocal)
 			End If
 		End If

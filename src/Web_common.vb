@@ -175,7 +175,7 @@ Public Sub Internet_connection_check(Optional ByVal tUrl As String = Nothing)
       L.Success = udtBoolean_extended.False_
       uError.Count += 1
       ' Either 20 local errors or 20 counted in uError.Count hands control to Infinite_loop.
-      If L.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(L) 'Temp.
+      If L.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(L) 'Temp.
       If uApp.Terminating = 0 Then
 
         Select Case L.Error_number
@@ -460,7 +460,7 @@ Finish:
     Stop
     L.Success = udtBoolean_extended.False_
     uError.Count += 1
-    If L.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(L) 'Temp.
+    If L.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(L) 'Temp.
   End If
 
   If L.Status = "Cancelled" _

@@ -182,7 +182,7 @@ completion:
         If uOp.Event_ = "" Or uLocals.Error_count <> 0 Or uError.Number <> 0 Or uApp.Terminating > 0 Then
             Stop
             uLocals.Success = udtBoolean_extended.False_ : uError.Count += 1
-            If uLocals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(uLocals)
+            If uLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(uLocals)
         End If
         If uUser.First_run_wizard Then uLocals.Action = "First run wizard step " & CStr(uUser.First_run_wizard_step) & " of " & CStr(uUser.First_run_wizard_max) Else uLocals.Action = "Completion"
 
@@ -342,7 +342,7 @@ completion:
         If uLocals.Error_count <> 0 Or uLocals.Status = "Cancelled" Or uLocals.Status = "Failed" Or uOp.Event_ = "" Or uError.Number <> 0 Or uApp.Terminating > 0 Then
             Stop
             uLocals.Success = udtBoolean_extended.False_ : uError.Count += 1
-            If uLocals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(uLocals)
+            If uLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(uLocals)
         End If
 
         uOp.Subr = ""

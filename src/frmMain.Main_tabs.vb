@@ -160,7 +160,7 @@ Skip_shortcut_meaning_error:
                     uError.Count += 1
                     ' After 20 errors, in this call or overall, Infinite_loop takes over so a
                     ' failing retry cannot repeat forever.
-                    If mP.Error_count >= 20 Or uError.Count >= 20 Then
+                    If mP.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                         Infinite_loop(mP)
                     End If
             End Select
@@ -178,7 +178,7 @@ Skip_error_reset:
                 mP.Error_count += 1
                 mP.Success = udtBoolean_extended.False_
                 uError.Count += 1
-                If mP.Error_count >= 20 Or uError.Count >= 20 Then
+                If mP.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                     Infinite_loop(mP)
                 End If
 
@@ -444,7 +444,7 @@ End_if_first_setup:
                         Stop
                         mP.Success = udtBoolean_extended.False_
                         uError.Count += 1
-                        If mP.Error_count >= 20 Or uError.Count >= 20 Then
+                        If mP.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                             Infinite_loop(mP)
                         End If
                 End Select

@@ -299,7 +299,7 @@ ErrorHandler_carry_on:
             uError.Count += 1
             ' Either a local or a global count of 20 errors is handed to Infinite_loop before any
             ' Resume.
-            If tLocals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(tLocals)
+            If tLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(tLocals)
             If uApp.Terminating = 0 Then
                 Select Case tLocals.Error_number
                     Case 0 : Error_clear(tLocals, False) : Resume

@@ -296,7 +296,7 @@ Err_:
         If Err.Number Then
             Stop : Locals.Error_count += 1 : Locals.Success = udtBoolean_extended.False_ : uError.Count += 1
             ' At 20 errors, counted locally or globally, Infinite_loop takes over.
-            If Locals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(Locals)
+            If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(Locals)
             If uApp.Terminating = 0 Then If Locals.Error_number = 0 Then Stop Else Stop : Error_display(Locals)
         End If
 
@@ -537,7 +537,7 @@ Exit_:
         uDialogue.Active = True
 
 Result_check:
-        If Not Locals.Error_count = 0 Or Locals.Status = "Cancelled" Or Locals.Status = "Failed" Or uOp.Event_ = "" Or Not uError.Number = 0 Or uApp.Terminating > 0 Then Stop : Locals.Success = udtBoolean_extended.False_ : uError.Count += 1 : If Locals.Error_count >= 20 Or uError.Count >= 20 Then Infinite_loop(Locals)
+        If Not Locals.Error_count = 0 Or Locals.Status = "Cancelled" Or Locals.Status = "Failed" Or uOp.Event_ = "" Or Not uError.Number = 0 Or uApp.Terminating > 0 Then Stop : Locals.Success = udtBoolean_extended.False_ : uError.Count += 1 : If Locals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then Infinite_loop(Locals)
 
 Exit_:
         Me.Refresh()

@@ -141,7 +141,7 @@ Main_exit:
             uError.Count += 1
 
             'Check error counter.
-            If uLocals.Error_count >= 20 Or uError.Count >= 20 Then
+            If uLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                 ' Twenty errors, counted locally or across the application in uError.Count, hand
                 ' control to Infinite_loop.
                 Infinite_loop(uLocals)
@@ -163,7 +163,7 @@ Error_handler:
             'Return negative operation status.
             uLocals.Success = udtBoolean_extended.False_
             uError.Count += 1
-            If uLocals.Error_count >= 20 Or uError.Count >= 20 Then
+            If uLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                 Infinite_loop(uLocals)
             ElseIf uApp.Terminating = 0 Then
                 Select Case uLocals.Error_number
@@ -807,7 +807,7 @@ Error_handler:
             uError.Count += 1
 
             'Check error counter.
-            If uLocals.Error_count >= 20 Or uError.Count >= 20 Then
+            If uLocals.Error_count >= udtError.Infinite_loop_limit Or uError.Count >= udtError.Infinite_loop_limit Then
                 Infinite_loop(uLocals)
             End If
             ' On failure, this line and the "check failed" line below are both appended, since the
