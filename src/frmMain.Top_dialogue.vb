@@ -194,7 +194,7 @@ Exit_:
         tabControl_top.TabPages.Remove(tabFirst_run_wizard)
 
         '----------------------------
-        uOp.Success = 1
+        uOp.Success = True
         uOp.Subr = ""
     End Sub
 
@@ -247,7 +247,7 @@ Exit_:
                 If uOp.Event_ = "" Or Not uOp.Success Or Not uError.Number = 0 Or uApp.Terminating > 0 Then Stop : Locals.Error_count += 1 : Locals.Status = "Cancelled" : Locals.Success = udtBoolean_extended.False_ : GoTo Exit_
             End If
             '---------------------------
-            uOp.Success = 0
+            uOp.Success = False
 
         Else
             '-------------------------------------------
@@ -307,7 +307,7 @@ Err_:
 
 Exit_:
         uOp.Subr = ""
-        If Locals.Success = udtBoolean_extended.True_ Then uOp.Success = 1 Else uOp.Success = 0
+        If Locals.Success = udtBoolean_extended.True_ Then uOp.Success = True Else uOp.Success = False
 
     End Sub
 
@@ -339,7 +339,7 @@ Exit_:
 
         uOp.Subr = Locals.Subr
         If uOp.Event_ = "" Or Not uOp.Success Or Not uError.Number = 0 Or uApp.Terminating > 0 Then Stop : Locals.Error_count += 1 : Locals.Status = "Failed" : Locals.Success = udtBoolean_extended.False_ : GoTo Exit_
-        uOp.Success = 0
+        uOp.Success = False
 
         '----------------------------
         Locals.Msg = frmMain_splitcontainer.SplitterDistance
@@ -359,7 +359,7 @@ Exit_:
 
                     uOp.Subr = Locals.Subr
                     If uOp.Event_ = "" Or Not uOp.Success Or Not uError.Number = 0 Or uApp.Terminating > 0 Then Stop : Locals.Error_count += 1 : Locals.Status = "Failed" : Locals.Success = udtBoolean_extended.False_ : GoTo Exit_
-                    uOp.Success = 0
+                    uOp.Success = False
                 End If
 
             ' Any tab other than tabMain or the wizard counts as a failure.
@@ -378,7 +378,7 @@ Exit_:
         If Locals.Error_count > 0 Or Locals.Status = "Cancelled" Or Locals.Status = "Failed" Or uOp.Event_ = "" Or Not uError.Number = 0 Or uApp.Terminating > 0 Then Locals.Success = udtBoolean_extended.False_ Else Locals.Success = udtBoolean_extended.True_
         '------------------------------------------------
         uOp.Subr = ""
-        If Locals.Success = udtBoolean_extended.True_ Then uOp.Success = 1 Else uOp.Success = 0
+        If Locals.Success = udtBoolean_extended.True_ Then uOp.Success = True Else uOp.Success = False
         If uOp.Event_ = Locals.Subr Then uOp.Event_ = ""
 
     End Sub
@@ -452,7 +452,7 @@ Exit_:
         ' Callees report through uOp.Success, 1 or 0. It is cleared after reading so the next
         ' call's result cannot be confused with this one.
         If uOp.Event_ = "" Or Not uOp.Success Or Not uError.Number = 0 Or uApp.Terminating > 0 Then Stop : Locals.Error_count += 1 : Locals.Status = "Failed" : Locals.Success = udtBoolean_extended.False_ : GoTo Result_check
-        uOp.Success = 0
+        uOp.Success = False
 
         Top_dialogue_groupbox.Text = uApp.App_name & ": Dialogue:"
         Top_dialogue_txtPrompt.Text = uDialogue.Prompt
@@ -548,7 +548,7 @@ Exit_:
         '--------------------------------------------------------------------------------
 Clean_up:
         uOp.Subr = ""
-        If Locals.Success = udtBoolean_extended.True_ Then uOp.Success = 1 Else uOp.Success = 0
+        If Locals.Success = udtBoolean_extended.True_ Then uOp.Success = True Else uOp.Success = False
     End Sub
 
 
