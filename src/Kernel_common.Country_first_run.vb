@@ -282,9 +282,9 @@ GetOut:
 
         With uApp
 
-            ' #1904-01-01# means first run not yet completed. Any other date skips all checks and
-            ' returns success at once.
-            If .First_run_completed_date = #1904-01-01# Then
+            ' Date_null (#1/1/1904#) means first run not yet completed. Any other date skips all
+            ' checks and returns success at once.
+            If .First_run_completed_date = udtuStandard_texts.Date_null Then
 
                 ' Four counted steps are folders, memory, resources and local. A development
                 ' machine adds one, making 5. Completion is recorded only when every step is

@@ -50,7 +50,7 @@ Partial Module Kernel_common
         If uOp.Called_from <> "First run" Then
             ' The sentinel date means the first run has not completed. In that state, a call from
             ' anywhere else runs First_run first.
-            If uAPP.First_run_completed_date = #1/1/1904# Then
+            If uAPP.First_run_completed_date = udtuStandard_texts.Date_null Then
                 'First run logic.
                 First_run()
                 If uOp.Event_ = "" _
@@ -77,7 +77,7 @@ Partial Module Kernel_common
         'Subroutine and operational initialisation.
         uOp.Subr = udtLocals.Subr
         frmMain.Statuslabel1_set(udtLocals.Subr & ": check folder structure...", False)
-        frmMain.txtDiagnostic_result_append(udtLocals.Subr & ": check folder structure..." & Chr(13) & Chr(10))
+        frmMain.txtDiagnostic_result_append(udtLocals.Subr & ": check folder structure..." & vbCrLf)
         ' This is set after the filters, so only errors from the checks below reach Error_handler.
         On Error GoTo Error_handler
 
@@ -111,7 +111,7 @@ Partial Module Kernel_common
             End If
         End If
         'Display.
-        frmMain.txtDiagnostic_result_append(" Passed." & Chr(13) & Chr(10))
+        frmMain.txtDiagnostic_result_append(" Passed." & vbCrLf)
 
 Skip_Profile_path_check:
 
@@ -141,7 +141,7 @@ Skip_Profile_path_check:
             uOp.Success = False
         End If
         'Display.
-        frmMain.txtDiagnostic_result_append(" Passed." & Chr(13) & Chr(10))
+        frmMain.txtDiagnostic_result_append(" Passed." & vbCrLf)
 
 Skip_Appdata_path_check:
 
@@ -197,7 +197,7 @@ Skip_Appdata_path_check:
             End If
         End If
         'Display.
-        frmMain.txtDiagnostic_result_append(" Passed." & Chr(13) & Chr(10))
+        frmMain.txtDiagnostic_result_append(" Passed." & vbCrLf)
 
 Skip_Prog_file_path_check:
 
@@ -224,7 +224,7 @@ Skip_Prog_file_path_check:
             uOp.Success = False
         End If
         'Display.
-        frmMain.txtDiagnostic_result_append(" Passed." & Chr(13) & Chr(10))
+        frmMain.txtDiagnostic_result_append(" Passed." & vbCrLf)
 
 Skip_Resources_path_check:
 
@@ -251,7 +251,7 @@ Skip_Resources_path_check:
             uOp.Success = False
         End If
         'Display.
-        frmMain.txtDiagnostic_result_append(" Passed." & Chr(13) & Chr(10))
+        frmMain.txtDiagnostic_result_append(" Passed." & vbCrLf)
 
 ' Reached by jumps from the Prog_file fallback when the nested run or the dialogue fails.
 Skip_Short_name_check:
@@ -359,7 +359,7 @@ Reporter:
         End If
         Log_write(udtLocals, 0, False)
         uOp.Subr = udtLocals.Subr
-        frmMain.txtDiagnostic_result_append(udtLocals.Subr & " completion." & Chr(13) & Chr(10))
+        frmMain.txtDiagnostic_result_append(udtLocals.Subr & " completion." & vbCrLf)
 
 ' Reached directly when First_run already did the work. uOp.Subr is cleared on every exit path.
 Check_folders_completion:
@@ -398,7 +398,7 @@ Check_folders_completion:
         'Operational filters
         '******
         If uOp.Called_from <> "First run" Then
-            If uAPP.First_run_completed_date = #1/1/1904# Then
+            If uAPP.First_run_completed_date = udtuStandard_texts.Date_null Then
                 'First run logic.
                 Stop
                 First_run()
@@ -428,7 +428,7 @@ Check_folders_completion:
         'Initialise udtLocals and udtError.
         udtLocals.Action = "Check resources"
         'Display.
-        frmMain.txtDiagnostic_result_append(udtLocals.Subr & "." & Chr(13) & Chr(10))
+        frmMain.txtDiagnostic_result_append(udtLocals.Subr & "." & vbCrLf)
         'Run through resources.
         For Each udtFile.File_name In uAPP.Resources
             'Initialise udtFile and udtError.
@@ -448,7 +448,7 @@ Check_folders_completion:
                 If Dir(udtFile.File_full_name) = "" Then
                     Dim boolReplace As Boolean = False
                     'Display.
-                    frmMain.txtDiagnostic_result_append(" not found. Attempting to replace it." & Chr(13) & Chr(10))
+                    frmMain.txtDiagnostic_result_append(" not found. Attempting to replace it." & vbCrLf)
                     'Initialise udtLocals and udtError.
                     udtLocals.Success = udtBoolean_extended.Null
                     'Check if this is installed from the workstation.
@@ -505,13 +505,13 @@ Check_folders_completion:
                     End If
                     If boolReplace Then
                         'Resource not found.
-                        udtLocals.Msg = "A required file is missing, " & Replace(udtLocals.Action, "Check ", "") & "." & Chr(13) & Chr(10)
+                        udtLocals.Msg = "A required file is missing, " & Replace(udtLocals.Action, "Check ", "") & "." & vbCrLf
                         udtLocals.Msg &= "Please re-install " & uAPP.App_name & "."
                         Msgbox_LIS_top(udtLocals.Msg, udtAlert_types.Critical, udtDialogue_types.Okay_only, udtLocals.Subr)
                         GoTo Check_res_completion
                     End If
                 Else
-                    frmMain.txtDiagnostic_result_append(" Passed." & Chr(13) & Chr(10))
+                    frmMain.txtDiagnostic_result_append(" Passed." & vbCrLf)
                 End If
             End If
             'Increment.
@@ -529,7 +529,7 @@ Check_res_completion:
         udtFile.File_full_name = ""
 
         'Display.
-        frmMain.txtDiagnostic_result_append(udtLocals.Subr & " completion." & Chr(13) & Chr(10))
+        frmMain.txtDiagnostic_result_append(udtLocals.Subr & " completion." & vbCrLf)
 
 Check_res_folder_completion:
 
@@ -571,7 +571,7 @@ Ender:
             frmMain.txtDiagnostic_result_append(udtLocals.Subr & " check failed.")
         Else
             udtLocals.Success = udtBoolean_extended.True_
-            frmMain.txtDiagnostic_result_append(udtLocals.Subr & " check completion." & Chr(13) & Chr(10))
+            frmMain.txtDiagnostic_result_append(udtLocals.Subr & " check completion." & vbCrLf)
         End If
         Log_write(udtLocals, 0, False)
         If uOp.Event_ = "" _

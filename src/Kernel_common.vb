@@ -270,7 +270,7 @@ Partial Module Kernel_common
 
             ' This date marks a first run that has never completed. Any other value skips
             ' First_run.
-            If uApp.First_run_completed_date = #1/1/1904# Then
+            If uApp.First_run_completed_date = udtuStandard_texts.Date_null Then
                 First_run()
 
                 If uOp.Event_ = "" Or uOp.Success = False Or uError.Number <> 0 Or uApp.Terminating > udtTerminating_levels.none Then

@@ -31,7 +31,7 @@ Partial Public Class frmMain
         uOp.Diagnostics.In_progress = True
         ' The completion date is reset before First_run. The label below is only written when the
         ' run succeeds.
-        uApp.First_run_completed_date = #1/1/1904#
+        uApp.First_run_completed_date = udtuStandard_texts.Date_null
         uApp.Progressbar_show = True
         ' This is only set when still zero, so the total of 6 set by Diagnostic check all is kept
         ' when this runs nested under it.

@@ -55,7 +55,7 @@ Partial Public Class frmMain
                     ' If any of the three completion dates still holds 1/1/1904, the tab title
                     ' gets " *". This happens only at insertion, so a page removed and inserted
                     ' again gains a second " *".
-                    tWrite_test = .Environment_dump_completed_date = #1/1/1904# Or .First_run_completed_date = #1/1/1904# Or .Memory_check_completed_date = #1/1/1904#
+                    tWrite_test = .Environment_dump_completed_date = udtuStandard_texts.Date_null Or .First_run_completed_date = udtuStandard_texts.Date_null Or .Memory_check_completed_date = udtuStandard_texts.Date_null
                     Select Case True
                         Case (tWrite_test = True) 'auto display for first time or not used yet
                             tabDiagnostic.Text = tabDiagnostic.Text & " *"

@@ -681,13 +681,13 @@ Error_handler:
         tabControl_main.SelectTab(tabDiagnostic)
 
         ' The sentinel date tested here marks a step that has not run.
-        If uApp.Environment_dump_completed_date = #1/1/1904# Then
+        If uApp.Environment_dump_completed_date = udtuStandard_texts.Date_null Then
             lblDiagnostic_env_dump.Text = "Not done yet."
         Else
             lblDiagnostic_env_dump.Text = Date_format_fn(uApp.Environment_dump_completed_date, False) 'Write the current date-time.
         End If
 
-        If uApp.First_run_completed_date = #1/1/1904# Then
+        If uApp.First_run_completed_date = udtuStandard_texts.Date_null Then
             lblDiagnostic_first_run.Text = "Not done yet."
         Else
             lblDiagnostic_first_run.Text = Date_format_fn(uApp.First_run_completed_date, False) 'Write the current date-time.
@@ -695,7 +695,7 @@ Error_handler:
 
         ' The memory check also treats the default Date value as not done. The two dates above are
         ' compared with the sentinel only, so a default value there would be formatted.
-        If uApp.Memory_check_completed_date = #12:00:00 AM# Or uApp.Memory_check_completed_date = #1/1/1904# Then
+        If uApp.Memory_check_completed_date = udtuStandard_texts.Time_null Or uApp.Memory_check_completed_date = udtuStandard_texts.Date_null Then
             lblDiagnostic_memory_check.Text = "Not done yet."
         Else
             lblDiagnostic_memory_check.Text = Date_format_fn(uApp.Memory_check_completed_date, False) 'Write the current date-time.
