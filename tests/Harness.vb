@@ -111,7 +111,7 @@ Public Class Driver
     ''' <summary>Where the start got to, as a line per value.</summary>
     Public Function Report() As String
         Return CStr(Eval(Function() String.Join(vbLf,
-            "Startup_sequence: " & uApp.Startup_sequence & " (38 = complete); Form_loaded: " & uOp.Form_loaded & "; Shown: " & Shown,
+            "Startup_sequence: " & uApp.Startup_sequence & " (" & CInt(StartupSequenceType.StartupSequenceComplete) & " = complete); Form_loaded: " & uOp.Form_loaded & "; Shown: " & Shown,
             "uDialogue.Active: " & uDialogue.Active & "; Prompt: " & If(uDialogue.Prompt, "(none)"),
             "Status label: " & Global.Template.My.MyProject.Forms.frmMain.ToolStripStatusLabel1.Text,
             "uError: " & uError.Number & " " & uError.Description & " (in " & uError.Last_error_sub & ")",
