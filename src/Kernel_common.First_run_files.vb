@@ -31,8 +31,8 @@ Partial Module Kernel_common
         Dim boolSuccess As Boolean
         ' These values are matched in the error handler's Select Case on udtLocals.Action, so each
         ' must stay distinct.
-        Dim strAction_appdata_create As String = "Check Profile_path"
-        Dim strAction_profile_create As String = "Check Appdata_path"
+        Dim strAction_profile_create As String = "Check Profile_path"
+        Dim strAction_appdata_create As String = "Check Appdata_path"
         Dim strAction_prog_files_create As String = "Check Prog_file_path"
         Dim strAction_res_create As String = "Check Resources"
         Dim strAction_short_name_create As String = "Check Short_name"
@@ -89,7 +89,7 @@ Partial Module Kernel_common
         '******
         'Check: Profile_path
         '******
-        udtLocals.Action = strAction_appdata_create
+        udtLocals.Action = strAction_profile_create
         'Initialise udtLocals and udtError.
         udtFile.File_path = uLIS.Profile_path
         'Display.
@@ -118,7 +118,7 @@ Skip_Profile_path_check:
         '******
         'Check: Appdata_path
         '******
-        udtLocals.Action = strAction_profile_create
+        udtLocals.Action = strAction_appdata_create
         'Initialise udtLocals and udtError.
         udtFile.File_path = uAPP.Appdata_path
         'Display.
@@ -296,14 +296,14 @@ Error_handler:
                         ' The action string picks the resume point, so udtLocals.Action must hold
                         ' one of the matched values when the error is raised.
                         Select Case udtLocals.Action
-                            Case strAction_appdata_create, "Create Profile_path"
+                            Case strAction_profile_create, "Create Profile_path"
                                 Err.Clear()
                                 Error_clear(udtLocals, False)
                                 udtLocals.Success = udtBoolean_extended.False_
                                 ' Resuming at the label clears the error and carries on with the
                                 ' next folder check.
                                 Resume Skip_Profile_path_check
-                            Case strAction_profile_create, "Create Appdata_path"
+                            Case strAction_appdata_create, "Create Appdata_path"
                                 Error_clear(udtLocals, False)
                                 udtLocals.Success = udtBoolean_extended.False_
                                 Resume Skip_Appdata_path_check
