@@ -152,9 +152,9 @@ Private Sub Load_sql_Mdb(ByVal sPath As String, ByVal sTable As String)
          dataReader = Cmd.ExecuteReader()
          Do While dataReader.Read
             ' Each row gets a new array sized to the field count, dropped at the next Read.
-            Dim row_Renamed(0 To dataReader.FieldCount - 1) As String
+            Dim tRow(0 To dataReader.FieldCount - 1) As String
             For iLoop = 0 To dataReader.FieldCount - 1
-               row_Renamed(iLoop) = If(dataReader.IsDBNull(iLoop), Nothing, CStr(dataReader.GetValue(iLoop)))
+               tRow(iLoop) = If(dataReader.IsDBNull(iLoop), Nothing, CStr(dataReader.GetValue(iLoop)))
             Next
             iLoop += 1
          Loop

@@ -29,16 +29,16 @@ Module Ftp_common
     Public Sub Ftp_download(ByRef tFile As udtFile, ByVal tUser_name As String, ByVal tPw As String)
         Dim uL As New udtLocals
         Stop
-        Dim tAnonymous As Boolean = False
-        On Error GoTo Err_Renamed
+        Dim tOverwrite As Boolean = False
+        On Error GoTo Error_handler
 
         uL.Subr = "Ftp download"
 
         ' A file already at the destination is not downloaded again and counts as no success.
         If Dir(tFile.Copy_destination) = "" Then
-            ' The seventh argument is overwrite, so tAnonymous decides whether the file may be
+            ' The seventh argument is overwrite, so tOverwrite decides whether the file may be
             ' replaced; the connection timeout is 100 milliseconds.
-            My.Computer.Network.DownloadFile(tFile.Copy_source, tFile.Copy_destination, tUser_name, tPw, True, 100, tAnonymous, FileIO.UICancelOption.DoNothing)
+            My.Computer.Network.DownloadFile(tFile.Copy_source, tFile.Copy_destination, tUser_name, tPw, True, 100, tOverwrite, FileIO.UICancelOption.DoNothing)
             uL.Success = udtBoolean_extended.True_
         Else
             Stop
@@ -56,7 +56,7 @@ Module Ftp_common
         End If
 
         uL.Action = "Main start"
-Err_Renamed:
+Error_handler:
 
         uL.Error_number = Err.Number
         uL.Error_description = Err.Description
@@ -86,7 +86,7 @@ Err_Renamed:
                             ' with overwrite on.
                             If InStr(Err.Description, "The remote server returned an error") > 0 Then
                                 Error_clear(uL, False)
-                                tAnonymous = True
+                                tOverwrite = True
                                 Resume
 
 Next_step:

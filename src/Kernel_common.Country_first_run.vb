@@ -23,8 +23,8 @@ Partial Module Kernel_common
         Dim English_name As String
         Dim Name As String
         Dim Native_name As String
-        Dim Language As String = vbNullString
-        Dim Date_format As String = ""
+        Dim Telephone_code As String = vbNullString
+        Dim Note As String = ""
 
         Locals.Subr = "Detect country"
         uOp.Subr = Locals.Subr
@@ -169,7 +169,7 @@ Partial Module Kernel_common
             If Not uMemory_ProgFiles.Database = "" And Not uMemory_ProgFiles.Database = "Off" Then
 
                 ' Only runs when the program-files database is configured and not switched "Off".
-                Call Country_detect_from_uMemory_ProgFiles(tCountry, Name, Currency_tla, Currency_format, Currency_symbol, Language, Date_format)
+                Call Country_detect_from_uMemory_ProgFiles(tCountry, Name, Currency_tla, Currency_format, Currency_symbol, Telephone_code, Note)
                 uOp.Subr = Locals.Subr
 
             End If

@@ -481,7 +481,7 @@ Get_out_2:
 
     End Sub
 
-    Private Sub frmMain_KeyUp(ByVal sender As Object, ByVal k As KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmMain_KeyDown(ByVal sender As Object, ByVal k As KeyEventArgs) Handles Me.KeyDown
         ' On key down, so that Key_handle's k.Handled stops the tab control from also moving on
         ' Ctrl+PgUp/PgDn (under Mono, KeyPreview lets the form handle the key first).
         Key_handle(k)

@@ -628,15 +628,15 @@ Error_handler:
     Private Sub lblAbout_link_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblAbout_link.MouseLeave
         Context_sensitive_help_set()
     End Sub
-    Private Sub lblAbout_support_link_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lblAbout_email_support_link.LinkClicked
+    Private Sub lblAbout_email_support_link_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lblAbout_email_support_link.LinkClicked
         Dim tURL As String = e.Link.LinkData
         Link_clicked(tURL)
         Me.lblAbout_email_support_link.LinkVisited = True
     End Sub
-    Private Sub lblAbout_support_link_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblAbout_email_support_link.MouseHover
+    Private Sub lblAbout_email_support_link_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblAbout_email_support_link.MouseHover
         txtCon_help.Text = "Email Kestrel Works Ltd support, at " & uLIS.Support_email & "."
     End Sub
-    Private Sub lblAbout_support_link_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblAbout_email_support_link.MouseLeave
+    Private Sub lblAbout_email_support_link_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblAbout_email_support_link.MouseLeave
         Context_sensitive_help_set()
     End Sub
     Private Sub lblAbout_support_web_page_link_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lblAbout_support_web_page_link.LinkClicked
