@@ -438,7 +438,7 @@ Error_handler:
         ' Any value whose Val is 0 is written as quoted text. For example, "abc", "" and 0 are
         ' quoted, while "12" and 3.5 are not. "12abc" has a Val of 12 but is not numeric, so it is
         ' also quoted.
-        If Val(tValue) = CInt(0) Then
+        If Val(tValue) = 0 Then
             uDb.Cmd_str &= tField & "='" & Replace(tValue, "'", "''") & "', " & vbCr
         ElseIf IsNumeric(tValue) Or tValue.GetType Is GetType(Boolean) Then
             uDb.Cmd_str &= tField & "=" & tValue & ", " & vbCr

@@ -77,7 +77,7 @@ Partial Module Kernel_common
                 ' When the message matches, it is left out of the "Error message" line and
                 ' Terminating is raised instead. Any non-zero Terminating makes the text-file
                 ' handler skip all of its recovery responses.
-                uApp.Terminating += CShort(1)
+                uApp.Terminating += 1S
             Else
                 tErrorMsg = tErrorMsg & vbCr & "Error message: " & uError.Message & "." & vbCr
             End If
@@ -371,7 +371,7 @@ Partial Module Kernel_common
                         If tLocals_external.Error_count <= 5 Then
                             tLocals_external.Action = "Retry"
                         Else
-                            uApp.Terminating += CShort(1)
+                            uApp.Terminating += 1S
                         End If
                     Case 75 'Permission denied on file (usually the case if a file is still open)
                         FileClose(FreeFile() - 1)
@@ -380,7 +380,7 @@ Partial Module Kernel_common
                         If tLocals_external.Error_count <= 5 Then
                             tLocals_external.Action = "Retry"
                         Else
-                            uApp.Terminating += CShort(1)
+                            uApp.Terminating += 1S
                             uError.Message = "Error logging is un-available, due to a computer session error. Please restart this machine as soon as possible."
                             Call Msgbox_LIS_top(uError.Message, udtAlert_types.Critical, udtDialogue_types.Okay_only, uOp.Subr)
                             uOp.Success = False
@@ -405,7 +405,7 @@ Partial Module Kernel_common
                         If uError.Count <= 5 Then
                             tLocals_external.Action = "Retry"
                         Else
-                            uApp.Terminating += CShort(1)
+                            uApp.Terminating += 1S
                         End If
                     Case Else
                         Stop
