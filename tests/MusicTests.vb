@@ -230,7 +230,12 @@ Public Class MusicTests
                          End Function, answer)
         End If
         Click(program, If(okay, "btnDialogue_okay_button", "btnDialogue_cancel_button"))
-        ' The save goes on after the dialogue closes, in the click that opened it.
+        ' The save goes on after the dialogue closes, in the click that opened it: once the dialogue
+        ' is hidden, the next call waits for that click to end.
+        Dim closing = Now.AddSeconds(5)
+        While CBool(program.Eval(Function() Global.Template.My.MyProject.Forms.frmDialogue.Visible)) AndAlso Now < closing
+            Threading.Thread.Sleep(50)
+        End While
         program.Eval(Function() Nothing)
         Return suggestion
     End Function
