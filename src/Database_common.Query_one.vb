@@ -254,7 +254,6 @@ Exit_:
         ' Today is written year first with slashes so the # date literal reads as the right
         ' date.
         strToday = Today.ToString("yyyy\/MM\/dd")
-        strToday = Replace(strToday, ".", "/")
         uL.Action = "Sql build select"
 
         uMemory.Table_name = uTables.Log

@@ -645,9 +645,6 @@ UpdateDone:
 
         tDate_str = tDate.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
 
-        tDate_str = Replace(tDate_str, ".", "-")
-        tDate_str = Replace(tDate_str, "/", "-")
-
         Answer = "Format(#" & tDate_str & "#, ""mm/dd/yyyy"")"
 
         '************************************
