@@ -113,7 +113,7 @@ Partial Public Class frmMain
             ElseIf InStr(gMusic.File_new_name, " - ") > 0 Then
 
                 gMusic.Track_artist = Trim(Strings.Left(gMusic.File_new_name, InStr(gMusic.File_new_name, " - ") - 1))
-                gMusic.Track_title = Trim(Mid(gMusic.File_new_name, InStr(gMusic.File_new_name, " - ") + 1))
+                gMusic.Track_title = Trim(Mid(gMusic.File_new_name, InStr(gMusic.File_new_name, " - ") + 3))
 
             ElseIf InStr(gMusic.File_new_name, "- ") > 0 Then
 
@@ -225,10 +225,10 @@ Partial Public Class frmMain
 
         If gMusic.Track_artist <> "" Then
 
-            If InStr(gMusic.Track_title, gMusic.Track_artist) > 0 Then
+            If InStr(gMusic.Track_title, gMusic.Track_artist) = 1 Then
 
-                ' This drops as many leading characters as the artist name has. Artist "Queen"
-                ' turns "Queen Bohemian Rhapsody" into "Bohemian Rhapsody".
+                ' A title that starts with the artist name loses as many leading characters as the
+                ' name has. Artist "Queen" turns "Queen Bohemian Rhapsody" into "Bohemian Rhapsody".
                 gMusic.Track_title = Mid(gMusic.Track_title, Len(gMusic.Track_artist) + 1)
                 gMusic.Track_title = Trim(gMusic.Track_title)
 

@@ -145,7 +145,7 @@ Partial Public Class frmMain
             If InStr(sFile, "\") > 0 Then sFile = Mid(sFile, InStr(sFile, "\") + 1)
             If InStr(sFile, "quot") > 0 Then Diagnostics.Debugger.Break() ' This needs to be manually fixed.
 
-            uFile.File_full_name = gMusic.Path_start & "\" & sFile
+            uFile.File_full_name = gMusic.Path_start & "\" & iRow.Cells(dgvMusic_naming_Original_name.Name).Value
             If File_properties_determine_fn(uFile) Then sFile = uFile.File_short_name Else Diagnostics.Debugger.Break()
 
             ' Fix any problematic language, in general.

@@ -471,8 +471,8 @@ Exit_point:
 
                     If uApp.Debug = True Then uLocal.Msg = dgvMusic_details.Rows.Count
 
-                    gMusic.File_original_name = dgvMusic_naming.SelectedCells(dgvMusic_naming_Original_name.Index).Value
-                    gMusic.File_new_name = Trim(dgvMusic_naming.SelectedCells(dgvMusic_naming_New_name.Index).Value)
+                    gMusic.File_original_name = dgvMusic_naming.SelectedCells(0).OwningRow.Cells(dgvMusic_naming_Original_name.Index).Value
+                    gMusic.File_new_name = Trim(dgvMusic_naming.SelectedCells(0).OwningRow.Cells(dgvMusic_naming_New_name.Index).Value)
 
                     ' A blank new name skips parsing and reports failure.
                     If gMusic.File_new_name = "" Then
@@ -507,10 +507,11 @@ Exit_point:
                                 ElseIf gMusic.Track_album = "" Then
 
                                     ' The 999 length takes the rest of the segment. The next line
-                                    ' needs a ")" after the "(" to cut the album out. " Title
-                                    ' (Album)" gives album "Album" and title "Title".
+                                    ' cuts the album at its ")", or keeps the rest when the bracket
+                                    ' is left open. " Title (Album)" gives album "Album" and title
+                                    ' "Title".
                                     gMusic.Track_album = Mid(Name_segment, InStr(Name_segment, "(") + 1, 999)
-                                    gMusic.Track_album = Microsoft.VisualBasic.Left(gMusic.Track_album, InStr(gMusic.Track_album, ")") - 1)
+                                    gMusic.Track_album = Microsoft.VisualBasic.Left(gMusic.Track_album, InStr(gMusic.Track_album & ")", ")") - 1)
 
                                     gMusic.Track_title = Trim(Microsoft.VisualBasic.Left(Name_segment, InStr(Name_segment, "(") - 1))
 
@@ -538,7 +539,7 @@ Exit_point:
                             ElseIf gMusic.Track_album = "" Then
 
                                 gMusic.Track_album = Mid(Name_segment, InStr(Name_segment, "(") + 1, 999)
-                                gMusic.Track_album = Microsoft.VisualBasic.Left(gMusic.Track_album, InStr(gMusic.Track_album, ")") - 1)
+                                gMusic.Track_album = Microsoft.VisualBasic.Left(gMusic.Track_album, InStr(gMusic.Track_album & ")", ")") - 1)
 
                                 gMusic.Track_title = Trim(Microsoft.VisualBasic.Left(Name_segment, InStr(Name_segment, "(") - 1))
 

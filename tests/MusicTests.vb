@@ -142,6 +142,32 @@ Public Class MusicTests
         End Try
     End Sub
 
+    ' A new name is read as it stands: a bracket left open after a comma or a hyphen, an artist
+    ' whose name ends the title, and " - " typed in place of the comma.
+    <Fact>
+    Public Sub Open_bracket_artist_in_the_title_and_a_typed_dash_are_read_as_they_stand()
+        Dim u = Unique()
+        Try
+            Mp3_make(u & "a - song (live.mp3", "", "", "")
+            Mp3_make(u & "b-song (live.mp3", "", "", "")
+            Mp3_make(u & "c - killer " & u & "c.mp3", "", "", "")
+            Using machine As New Machine()
+                Dim program = Music_tab(machine)
+                Dim v = StrConv(u, VbStrConv.ProperCase)
+                Select_row(program, u & "a - ")
+                Assert.Equal({v & "a | ", " | ", " | 1999", " | ", "Song (Live | ", " | ", " | Pop"}, Details(program))
+                Select_row(program, u & "b-")
+                Assert.Equal({v & "b | ", " | ", " | 1999", " | ", "Song (Live | ", " | ", " | Pop"}, Details(program))
+                Select_row(program, u & "c - ")
+                Assert.Equal({v & "c | ", " | ", " | 1999", " | ", "Killer " & v & "c | ", " | ", " | Pop"}, Details(program))
+                Save_one(program, v & "d - Third Song")
+                Assert.True(File.Exists(Path.Combine(Music_folder, "Music", v & "d", v & "d, Third Song.mp3")), String.Join(vbLf, Directory.GetFiles(Path.Combine(Music_folder, "Music"), "*", SearchOption.AllDirectories)))
+            End Using
+        Finally
+            Clean(u)
+        End Try
+    End Sub
+
     ' ---- What the tests share ----
 
     Private Shared Function Unique() As String
