@@ -39,12 +39,15 @@ Partial Module Kernel_common
         English_name = System.Globalization.RegionInfo.CurrentRegion.EnglishName                       ' E.g. "United States"
         Name = System.Globalization.RegionInfo.CurrentRegion.Name                                      ' E.g. "US"
         Native_name = System.Globalization.RegionInfo.CurrentRegion.NativeName                          ' E.g. "United States"
+        ' A country other than the system region's takes none of the region's values; the lookups
+        ' below are left to find its own.
+        If tCountry <> "" And tCountry <> Display_name And tCountry <> English_name Then Name = "" : English_name = "" : Currency_tla = "" : Currency_symbol = ""
 
         ' Currency_format always starts empty, so this test is always true and the region lookup
         ' below always runs, even when a country is passed in.
         If tCountry = "" Or Currency_tla = "" Or Currency_format = "" Or Currency_symbol = "" Then
-            ' Name is the current region's two-letter code. The country passed in never chooses
-            ' the branch.
+            ' Name is the current region's two-letter code, or "" for a country passed in that is
+            ' not the region's.
             Select Case Name
 
                 Case "AU"
@@ -203,7 +206,8 @@ Partial Module Kernel_common
             ' by a real change.
             If tSet_active Then
 
-                ' The stored country is the English name, not tCountry.
+                ' The stored country is the English name: the region's own, or tCountry when that
+                ' is another country.
                 If uActive.Country <> English_name Then
                     uActive.Country = English_name
                     uUser.Preferences_changed = True

@@ -218,7 +218,8 @@ Finished:
 
         Local.Action = "Set settings common"
         Local.Action = "Set speech value"
-        scrolSettings_speech.Value = uUser.Speech
+        ' -1 (unset) is below the scrollbar's minimum, so it is left to the fallback below.
+        If uUser.Speech <> -1 Then scrolSettings_speech.Value = uUser.Speech
         If uUser.Speech = -1 Then
             Stop
             scrolSettings_speech.Value = 2

@@ -56,11 +56,17 @@ Public Class SettingsTests
             program.Run(Sub() GetType(NotifyIcon).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main().NotifyIcon1, {EventArgs.Empty}))
             Assert.Equal("True False", CStr(program.Eval(Function() Main().Visible & " " & Main().NotifyIcon1.Visible)))
 
+            ' An unset speech level (-1) shows as 2; a country that is not this machine's region,
+            ' with its currency missing, is kept and not swapped for the region's.
             program = machine.Start()
             Assert.True(CBool(program.Eval(Function() uOp.Form_loaded AndAlso Not uDialogue.Active)), program.Report())
-            program.Run(Sub() Main().SettingsToolStripMenuItem.PerformClick())
-            Assert.Equal("Ann True True New Zealand", CStr(program.Eval(Function() String.Join(" ", Main().txtSettings_first_name.Text, Main().chkSettings_min_sys_tray.Checked,
-                Main().rdoSettings_theme_dark.Checked, Main().cboSettings_country.Text))))
+            program.Run(Sub()
+                            uUser.Speech = -1
+                            uActive.Currency_symbol = ""
+                            Main().SettingsToolStripMenuItem.PerformClick()
+                        End Sub)
+            Assert.Equal("Ann True True New Zealand 2 New Zealand", CStr(program.Eval(Function() String.Join(" ", Main().txtSettings_first_name.Text, Main().chkSettings_min_sys_tray.Checked,
+                Main().rdoSettings_theme_dark.Checked, Main().cboSettings_country.Text, Main().scrolSettings_speech.Value, uActive.Country))))
         End Using
     End Sub
 
