@@ -63,20 +63,23 @@ Public Class frmDialogue
             Dim tmp_L As Integer = frmMain.Left
 
             .Action = "Check or set form parameters"
-            ' frmMain's two tab controls stay disabled while the dialogue is up. Only the Okay and
-            ' Cancel handlers enable them again.
+            ' frmMain's two tab controls stay disabled while the dialogue is up. The Okay and Cancel
+            ' handlers enable them again, as does a file browse that ends with no file.
             frmMain.tabControl_top.Enabled = False
             frmMain.btnFirst_run_back.BackColor = Color.Transparent
             frmMain.btnFirst_run_next.BackColor = Color.Transparent
             frmMain.btnFirst_run_cancel.BackColor = Color.Transparent
             frmMain.tabControl_main.Enabled = False
-            ' An empty Prompt means file browsing. Dialogue_result has not been reset to None yet
-            ' at this point; that happens after placement.
+            ' An empty Prompt means file browsing. The chosen file's full path is the response,
+            ' and "" means none was chosen; the dialogue then closes and frmMain's tabs are enabled
+            ' again.
             If uDialogue.Prompt = "" Then
                 Stop
-                Get_file_name()
-                If uDialogue.Dialogue_result = DialogResult.None Then
+                uDialogue.Response_str = Get_file_name()
+                If uDialogue.Response_str = "" Then
                     .Success = udtBoolean_extended.False_
+                    frmMain.tabControl_top.Enabled = True
+                    frmMain.tabControl_main.Enabled = True
                     Me.Close()
                 End If
                 GoTo ExitPoint  ' this was put in just as a point in case I come back to handle different situations
@@ -228,7 +231,8 @@ Public Class frmDialogue
             uDialogue.Dialogue_result = DialogResult.None
 
             .Action = "Set form items"
-            If Not Me.Modal = True Then ' then make the dialogue box modeless
+            ' A top-level form can't take a parent control, so only an embedded dialogue is given one.
+            If Not Me.Modal = True And Not Me.TopLevel Then ' then make the dialogue box modeless
                 Me.Parent = uDialogue.Parent
             End If
             ' Owner must be a Form, so it is only assigned when the type name contains "frm".
