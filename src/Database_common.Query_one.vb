@@ -197,9 +197,9 @@ Exit_:
             tWhere_value = Replace(tWhere_value, ".", "-")
             uMemory.Cmd_str = "SELECT " & tSelect_field & " FROM " & tTable_name & " WHERE " & "[" & tWhere_field & "]=Format (#" & tWhere_value & "#, ""yyyy.mm.dd"")"
         Else
-            ' Val decides the quoting. "abc" and "0" are quoted, while "42" and "12abc" go in
-            ' unquoted, since Val("12abc") = 12.
-            If Val(tWhere_value) = 0 Then
+            ' A number goes in unquoted, so "42" and "0" are bare, while "abc" and "12abc" are
+            ' quoted.
+            If Not IsNumeric(tWhere_value) Then
                 uMemory.Cmd_str = "SELECT " & tSelect_field & " FROM " & tTable_name & " WHERE " & "[" & tWhere_field & "]=" & "'" & tWhere_value & "'"
             Else
                 uMemory.Cmd_str = "SELECT " & tSelect_field & " FROM " & tTable_name & " WHERE " & "[" & tWhere_field & "]=" & tWhere_value

@@ -37,8 +37,8 @@ Module Ftp_common
         ' A file already at the destination is not downloaded again and counts as no success.
         If Dir(tFile.Copy_destination) = "" Then
             ' The seventh argument is overwrite, so tOverwrite decides whether the file may be
-            ' replaced; the connection timeout is 100 milliseconds.
-            My.Computer.Network.DownloadFile(tFile.Copy_source, tFile.Copy_destination, tUser_name, tPw, True, 100, tOverwrite, FileIO.UICancelOption.DoNothing)
+            ' replaced; the connection timeout is 100 seconds.
+            My.Computer.Network.DownloadFile(tFile.Copy_source, tFile.Copy_destination, tUser_name, tPw, True, 100000, tOverwrite, FileIO.UICancelOption.DoNothing)
             uL.Success = udtBoolean_extended.True_
         Else
             Stop

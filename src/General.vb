@@ -8,7 +8,7 @@ Module General
         Stop
 
         Dim tCard_number_check_return As String = Nothing
-        Dim tCheck_collection_return As Boolean = False
+        Dim tCheck_collection_return As Boolean = True ' each rejecting branch below sets it False
         Dim tCredit_card_issuer_identification As String = Nothing
         Dim tCredit_card_issuer_identification_number As String = Nothing
         Dim tCredit_card_digit As String = Nothing
@@ -311,8 +311,9 @@ Next_step:
             tReturnCode = -1
         End If
 
-        ' The dialog result is not kept in uOp.Result.
+        ' The dialog result is not kept in uOp.Result. The check's outcome is kept in uOp.Success.
         uOp.Result = Nothing
+        uOp.Success = tCheck_collection_return
 
 
     End Sub

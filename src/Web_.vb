@@ -90,7 +90,7 @@ Friend Module Web_
 					tConnection._Last_read_length = tConnection._Stream.EndRead(tResult)
 
 					If tConnection._Last_read_length > 0 Then
-						tString = System.Text.Encoding.ASCII.GetString(tConnection._Buffer)
+						tString = System.Text.Encoding.ASCII.GetString(tConnection._Buffer, 0, tConnection._Last_read_length)
 						tConnection._Append_method.Invoke(tString)
 					End If
 
@@ -402,7 +402,7 @@ Error_:
 		uOp.Subr = cSubr
 
 		Dim client As New System.Net.WebClient()
-		If Left(tUrl, 7) <> "http://" Then
+		If Left(tUrl, 7) <> "http://" And Left(tUrl, 8) <> "https://" Then
 			tUrl = "http://" + tUrl
 		End If
 		Dim uUTF8 As New System.Text.UTF8Encoding
@@ -448,7 +448,7 @@ Error_:
 		' Group 1 holds either the quoted value without its quotes or the unquoted run up to
 		' whitespace, e.g. href = "/x" gives /x. Matching ignores case, and duplicates are kept in
 		' page order.
-		Dim oLinkRegex As Regex = New Regex("a.*href\s*=\s*(?:""(?<1>[^""]*)""|(?<1>\S+))", RegexOptions.Compiled Or RegexOptions.IgnoreCase)
+		Dim oLinkRegex As Regex = New Regex("a.*?href\s*=\s*(?:""(?<1>[^""]*)""|(?<1>\S+))", RegexOptions.Compiled Or RegexOptions.IgnoreCase)
 		Dim tLink As String
 
 		oLinks = oLinkRegex.Match(HTML)
@@ -470,7 +470,7 @@ Error_:
 		Dim tImagesList As New ArrayList()
 		Dim tImages As Match
 		' Same capture rules as Parse_links_fn, applied to img src.
-		Dim tImageRegex As Regex = New Regex("img.*src\s*=\s*(?:""(?<1>[^""]*)""|(?<1>\S+))", RegexOptions.Compiled Or RegexOptions.IgnoreCase)
+		Dim tImageRegex As Regex = New Regex("img.*?src\s*=\s*(?:""(?<1>[^""]*)""|(?<1>\S+))", RegexOptions.Compiled Or RegexOptions.IgnoreCase)
 		Dim tImage As String
 
 		tImages = tImageRegex.Match(tHtml)
