@@ -317,6 +317,7 @@ Error_:
 					Stop
 					Error_display(uLocal)
 				End If
+				FileClose(FileNumber)
 			End If
 		End With
 		uOp.Subr = ""
